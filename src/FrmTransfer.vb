@@ -481,12 +481,12 @@ Public Class FrmTransfer
                         End If
                     End If
 
-                Case MethodOfLink.NetDirectory
+                Case MethodOfLink.Offline
                     If (GLOBAL_HashTable(HTKey.ImportPath)) <> "" Then
                         ImportToDisc()
                     End If
 
-                Case MethodOfLink.IP
+                Case MethodOfLink.FTP
                     DownLoadFile()
 
                     If (GLOBAL_HashTable(HTKey.ImportPath)) <> "" Then

@@ -420,9 +420,9 @@ Module MdlDataSendReceive
             OutBoxID = Drow("ID")
             LocId = Drow("LocationId")
             FileName = "From_" & CurrentLocationcode & "_" & "To_" & ToLocationID.ToString + "_Id_" & OutBoxID & "_Time_" & CurrentDT + ".xml"
-            Dim FolderRights As New Security.AccessControl.DirectorySecurity
+            Dim FolderRights As New System.Security.AccessControl.DirectorySecurity
             ' Add the FileSystemAccessRule to the security settings. 
-            FolderRights.AddAccessRule((New Security.AccessControl.FileSystemAccessRule("Everyone", Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.InheritanceFlags.ContainerInherit Or Security.AccessControl.InheritanceFlags.ObjectInherit, Security.AccessControl.PropagationFlags.None, Security.AccessControl.AccessControlType.Allow)))
+            FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
 
             Dim LocFile As String = GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & ToLocationName & "\" & FileName
             If My.Computer.FileSystem.DirectoryExists(GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & ToLocationName & "\") = False Then
@@ -462,9 +462,9 @@ Module MdlDataSendReceive
         Dim ZipFiles As ReadOnlyCollection(Of String)
 
         Try
-            Dim FolderRights As New Security.AccessControl.DirectorySecurity
+            Dim FolderRights As New System.Security.AccessControl.DirectorySecurity
             ' Add the FileSystemAccessRule to the security settings. 
-            FolderRights.AddAccessRule((New Security.AccessControl.FileSystemAccessRule("Everyone", Security.AccessControl.FileSystemRights.FullControl, Security.AccessControl.InheritanceFlags.ContainerInherit Or Security.AccessControl.InheritanceFlags.ObjectInherit, Security.AccessControl.PropagationFlags.None, Security.AccessControl.AccessControlType.Allow)))
+            FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
 
             If My.Computer.FileSystem.DirectoryExists(ImportPath) = False Then
                 ' Create the Directory if it does not exist.
@@ -1376,7 +1376,7 @@ Module MdlDataSendReceive
 
                 Dim IPUrl As String = ""
                 If GLOBAL_HashTable(HTKey.LinkURL) Is Nothing OrElse GLOBAL_HashTable(HTKey.LinkURL) = "" Then
-                    IPUrl = rs_Location.Tables(0).Select("LocationID = " & GLOBAL_HashTable(HTKey.MLDefaultLocation)).FirstOrDefault("LocationCode")
+                    IPUrl = rs_Location.Tables(0).Select("LocationID = " & GLOBAL_HashTable(HTKey.MLDefaultLocation)).FirstOrDefault()("LocationCode")
                     IPUrl = GLOBAL_HashTable(HTKey.MLGUID).ToString.Replace("-", "") & IPUrl
                     HashTableAddOrUpdate(HTKey.LinkURL, IPUrl)
                 Else
@@ -1418,7 +1418,7 @@ Module MdlDataSendReceive
         Dim strRemotePath As String
         Dim objService As New IxrinixService.Service1Client
         If GLOBAL_HashTable(HTKey.MethodOfLink) = BraviRia.MethodOfLink.LinkWithoutIP Then
-            strRemotePath = rs_Location.Tables(0).Select("LocationID = " & iLocationID).FirstOrDefault("LocationCode")
+            strRemotePath = rs_Location.Tables(0).Select("LocationID = " & iLocationID).FirstOrDefault()("LocationCode")
             strRemotePath = "http://" & GLOBAL_HashTable(HTKey.MLGUID).ToString.Replace("-", "") & strRemotePath & ".linkrelay.example/fr6"
             objService.ChannelFactory.Endpoint.Address = New EndpointAddress(New Uri(strRemotePath, UriKind.Absolute))
         Else

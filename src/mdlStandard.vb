@@ -883,6 +883,7 @@ Public Module mdlStandard
 
     Public Enum MLExportImportDataType As Integer
 
+        None = -1
         Contra = 0
         CreditNote
         DebitNote
