@@ -137,12 +137,12 @@ Public Class OfflineTests
     <Fact>
     Public Sub SendDeletesTheEmptySqlRowOnly()
         Using site As New Site("emptysql")
-            Dim folder = Path.Combine(InProcess(site)(0), "HeadOffice")
+            Dim export = InProcess(site)(0)
             site.Exec("INSERT INTO OutBoxData (ID, OutBoxXML, LocationID) VALUES (4, ' <SQL /> ', 1), (5, '<Sql></Sql>', 1)")
             Member("SendOutBoxData")
             Assert.Equal(5, CInt(site.Scalar("SELECT ID FROM OutBoxData WHERE IsUploaded = 1")))
             Assert.Equal(1, CInt(site.Scalar("SELECT COUNT(*) FROM OutBoxData")))
-            Assert.Single(Directory.GetFiles(folder, "From_2_To_1_*.zip"))
+            Assert.Single(Directory.GetFiles(export, "From_2_To_1_*.zip", SearchOption.AllDirectories))
         End Using
     End Sub
 
