@@ -19,7 +19,7 @@ Public Class Site
     Public Sub New(ByVal name As String)
         Folder = Path.Combine(Path.GetTempPath(), "braviria-tests", name & Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(Folder)
-        For Each f In {"BraviRia.exe", "BraviRia.Stubs.dll", "log4net.dll"}
+        For Each f In {"BraviRia.exe", "BraviRia.Stubs.dll", "log4net.dll", "MailKit.dll", "MimeKit.dll", "BouncyCastle.Cryptography.dll", "System.Buffers.dll", "System.Formats.Asn1.dll", "System.Memory.dll", "System.Numerics.Vectors.dll", "System.Runtime.CompilerServices.Unsafe.dll", "System.Threading.Tasks.Extensions.dll"}
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, f), Path.Combine(Folder, f))
         Next
         ConfigFile = Path.Combine(Folder, "BraviRia.exe.config")
