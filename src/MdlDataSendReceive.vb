@@ -1078,7 +1078,7 @@ Module MdlDataSendReceive
                                 LocFiles = DirInfo.GetFiles("*.xml")
                                 If ActualFileCount > 0 Then
                                     For j = 0 To ActualFileCount - 1
-                                        My.Computer.FileSystem.DeleteFile(LocFiles(j).FullName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+                                        My.Computer.FileSystem.DeleteFile(LocFiles(j).FullName)
                                     Next
                                 End If
                                 FrmTransfer.Zip1.Reset()
@@ -1162,8 +1162,8 @@ Module MdlDataSendReceive
             If foundFiles.Count > 0 Then
                 For i = 0 To foundFiles.Count - 1
                     FileName = foundFiles.Item(i)
-                    ZipFileName = foundFiles.Item(i).Split("\"c)(UBound(foundFiles.Item(i).Split("\"c)))
-                    If foundFiles.Item(i).Split("\"c)(UBound(foundFiles.Item(i).Split("\"c)) - 1).ToString.ToLower = "export" Then
+                    ZipFileName = foundFiles.Item(i).Split(Path.DirectorySeparatorChar)(UBound(foundFiles.Item(i).Split(Path.DirectorySeparatorChar)))
+                    If foundFiles.Item(i).Split(Path.DirectorySeparatorChar)(UBound(foundFiles.Item(i).Split(Path.DirectorySeparatorChar)) - 1).ToString.ToLower = "export" Then
 
                     Else
                         Dim objFTP As New Syverio.ftp.FTPclient("ftp://" & FTPHost & IIf(FTPPort = "21", "", ":" & FTPPort), FTPUser, FTPPass, FTPDirectory, IIf(FTPAuthentication = "False", False, True))
