@@ -1078,7 +1078,7 @@ Module MdlDataSendReceive
                                 LocFiles = DirInfo.GetFiles("*.xml")
                                 If ActualFileCount > 0 Then
                                     For j = 0 To ActualFileCount - 1
-                                        My.Computer.FileSystem.DeleteFile(LocFiles(j).FullName)
+                                        FileIO.FileSystem.DeleteFile(LocFiles(j).FullName, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
                                     Next
                                 End If
                                 FrmTransfer.Zip1.Reset()
