@@ -1340,9 +1340,9 @@ Module MdlDataSendReceive
 
         Dim startInfo As New ProcessStartInfo
 
-        startInfo.WorkingDirectory = My.Application.Info.DirectoryPath + "\API\"
+        startInfo.WorkingDirectory = Path.Combine(My.Application.Info.DirectoryPath, "API")
 
-        startInfo.FileName = "SyveRioAPI.exe"
+        startInfo.FileName = Path.Combine(startInfo.WorkingDirectory, "SyverioAPI.exe")
 
         startInfo.CreateNoWindow = True
         startInfo.WindowStyle = ProcessWindowStyle.Hidden

@@ -2395,7 +2395,7 @@ err__rgb2Hex:
         Dim RemSS As New IxrinixService.Service1Client
 
         Try
-            RemSS = SetRemoteAccess(ServicePath, "")
+            RemSS = SetRemoteAccess(1, ServicePath)
         Catch ex As Exception
 
         End Try
