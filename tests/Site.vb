@@ -68,6 +68,14 @@ Public Class Site
         doc.Save(ConfigFile)
     End Sub
 
+    ''' <summary>Points the config at the local data service: the client endpoint and ServiceAddress (its port last).</summary>
+    Public Sub SetLocalService(ByVal url As String)
+        SetSetting("ServiceAddress", url.Substring(0, url.LastIndexOf("/"c)))
+        Dim doc = XDocument.Load(ConfigFile)
+        doc.Root.Element("system.serviceModel").Element("client").Element("endpoint").@address = url
+        doc.Save(ConfigFile)
+    End Sub
+
     ''' <summary>This location (Server row, its LocationMaster row, user 1) and its global options.</summary>
     Public Sub MakeLocation(ByVal locationId As Integer, ByVal name As String, ByVal methodOfLink As Integer, Optional ByVal version As Double = 8.0006, Optional ByVal guid As String = "7f3a9c1e-0b2d-4e5f-8a6b-1c2d3e4f5a6b")
         Exec("INSERT INTO Server (LocationID, MLExeVersion, MLGUID) VALUES (@p0, @p1, @p2)", locationId, version, guid)
