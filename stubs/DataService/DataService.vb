@@ -42,9 +42,14 @@ Public Class DataService
 
     Public Shared Db As SqlDatabase
 
-    ''' <summary>"" when the caller's version (where given) and hash are this database's; else what the client reads.</summary>
+    ''' <summary>"" when the caller's version (where given) and hash are this database's; else what the client reads, or the database's error.</summary>
     Private Shared Function Refuse(ByVal version As String, ByVal hash As String) As String
-        Dim row = Db.ExecuteDataSet(CommandType.Text, "SELECT S.DatabaseVersion, S.MLGUID, U.UserID, U.Password FROM Server AS S, UserMaster AS U WHERE U.UserID = 1").Tables(0).Rows(0)
+        Dim row As DataRow
+        Try
+            row = Db.ExecuteDataSet(CommandType.Text, "SELECT S.DatabaseVersion, S.MLGUID, U.UserID, U.Password FROM Server AS S, UserMaster AS U WHERE U.UserID = 1").Tables(0).Rows(0)
+        Catch ex As Exception
+            Return ex.Message
+        End Try
         If version <> "" AndAlso Val(version) <> Val(row("DatabaseVersion")) Then
             Return "Version mismatch: the database is version " & row("DatabaseVersion").ToString() & ", the data " & version
         End If
