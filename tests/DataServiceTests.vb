@@ -66,7 +66,7 @@ Public Class DataServiceTests
             services.Add(Serve(HeadOfficeUrl, HeadOffice))
             services.Add(Serve(LocalUrl, Branch))
             Branch.Start("start")
-            Assert.True(Branch.WaitForLog(logLine))
+            Assert.True(Branch.WaitForLog(logLine, 60), Branch.Log)
         End Sub
 
         ''' <summary>Runs BraviRia with one outbox row for head office, until it has sent it and the row is gone.</summary>
