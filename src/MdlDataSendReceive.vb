@@ -394,6 +394,9 @@ Module MdlDataSendReceive
             logger.Log("No Local Data Service found", LogType.Sync)
             End
         End If
+        ' Mono's WCF reads its client configuration unsafely: the first client is made here, before
+        ' the send and receive threads make theirs at the same moment.
+        Dim firstClient As New IxrinixService.Service1Client
 
     End Sub
     Public Function ExportFromDisc(ByVal Drow As DataRow) As Boolean
