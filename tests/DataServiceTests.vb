@@ -42,10 +42,6 @@ Public Class DataServiceTests
                             New XElement("Insert", New XAttribute("Table", "usermaster"), New XElement("userid", id), New XElement("username", name), New XElement("password", "pw"))).ToString()
     End Function
 
-    Private Shared Sub AddOutbox(ByVal site As Site, ByVal id As Integer, ByVal xml As String, ByVal locationId As Integer)
-        site.Exec("INSERT INTO OutBoxData (ID, OutBoxXML, LocationID) VALUES (@p0, @p1, @p2)", id, xml, locationId)
-    End Sub
-
     ''' <summary>Head office (location 1) and a branch (location 2, link by IP), each with its data service.</summary>
     Private Class Pair
         Implements IDisposable
@@ -71,14 +67,10 @@ Public Class DataServiceTests
 
         ''' <summary>Runs BraviRia with one outbox row for head office, until it has sent it and the row is gone.</summary>
         Public Sub SendOne(ByVal xml As String)
-            AddOutbox(Branch, 1, xml, 1)
+            Branch.AddOutbox(1, xml, 1)
             Run("Total data sent IP: 1")
-            Assert.Equal(0L, Count(Branch, "OutBoxData"))
+            Assert.Equal(0, Branch.Count("OutBoxData"))
         End Sub
-
-        Public Function Count(ByVal site As Site, ByVal sql As String) As Long
-            Return CLng(site.Scalar("SELECT COUNT(*) FROM " & sql))
-        End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
             Branch.Dispose()
@@ -103,11 +95,11 @@ Public Class DataServiceTests
     <Fact>
     Public Sub ReceiveByIPAppliesHeadOfficeRowsForTheBranch()
         Using pair As New Pair()
-            AddOutbox(pair.HeadOffice, 7, InsertUser(3, "cashier"), 2)
-            AddOutbox(pair.HeadOffice, 8, InsertUser(4, "other"), 3)
+            pair.HeadOffice.AddOutbox(7, InsertUser(3, "cashier"), 2)
+            pair.HeadOffice.AddOutbox(8, InsertUser(4, "other"), 3)
             pair.Run("Number of data received by IP: 1")
             Assert.Equal("cashier", pair.Branch.Scalar("SELECT UserName FROM UserMaster WHERE UserID = 3"))
-            Assert.Equal(0L, pair.Count(pair.Branch, "UserMaster WHERE UserID = 4"))
+            Assert.Equal(0, pair.Branch.Count("UserMaster WHERE UserID = 4"))
             Assert.Equal(8L, pair.HeadOffice.Scalar("SELECT ID FROM OutBoxData"))
         End Using
     End Sub
@@ -152,7 +144,7 @@ Public Class DataServiceTests
         Using pair As New Pair()
             pair.HeadOffice.Exec("UPDATE Server SET DatabaseVersion = @p0", "1.0002")
             pair.SendOne(InsertUser(2, "clerk"))
-            Assert.Equal(0L, pair.Count(pair.HeadOffice, "UserMaster WHERE UserID = 2"))
+            Assert.Equal(0, pair.HeadOffice.Count("UserMaster WHERE UserID = 2"))
         End Using
     End Sub
 
@@ -160,11 +152,11 @@ Public Class DataServiceTests
     <Fact>
     Public Sub EmptyBatchesAreDeleted()
         Using pair As New Pair()
-            AddOutbox(pair.Branch, 1, "<Sql />", 1)
-            AddOutbox(pair.HeadOffice, 7, "<Sql />", 2)
+            pair.Branch.AddOutbox(1, "<Sql />", 1)
+            pair.HeadOffice.AddOutbox(7, "<Sql />", 2)
             pair.Run("Number of data received by IP: 1")
-            Assert.Equal(0L, pair.Count(pair.HeadOffice, "OutBoxData"))
-            Assert.True(Site.WaitFor(Function() pair.Count(pair.Branch, "OutBoxData") = 0, 10))
+            Assert.Equal(0, pair.HeadOffice.Count("OutBoxData"))
+            Assert.True(Site.WaitFor(Function() pair.Branch.Count("OutBoxData") = 0, 10))
         End Using
     End Sub
 
@@ -173,7 +165,7 @@ Public Class DataServiceTests
     Public Sub UnreachableHeadOfficeKeepsTheOutboxRow()
         Using site As New Site("local")
             site.MakeLocation(2, "Branch", 52)
-            AddOutbox(site, 1, InsertUser(2, "clerk"), 1)
+            site.AddOutbox(1, InsertUser(2, "clerk"), 1)
             Dim service = Serve(LocalUrl, site)
             Try
                 HashTableAddOrUpdate(HTKey.MethodOfLink, MethodOfLink.IP)
@@ -198,12 +190,11 @@ Public Class DataServiceTests
         rs_Location = New DataSet()
         rs_Location.Tables.Add(locations)
         HashTableAddOrUpdate(HTKey.MLGUID, Guid)
-        Dim setRemoteAccess = GetType(clsDataAccess).Assembly.GetType("BraviRia.MdlDataSendReceive").GetMethod("SetRemoteAccess")
         HashTableAddOrUpdate(HTKey.MethodOfLink, MethodOfLink.LinkWithoutIP)
-        Dim client As Object = setRemoteAccess.Invoke(Nothing, {2, ""})
+        Dim client As Object = Site.CallModule("SetRemoteAccess", 2, "")
         Assert.Equal("http://7f3a9c1e0b2d4e5f8a6b1c2d3e4f5a6bL2.linkrelay.example/fr6", CStr(client.Endpoint.Address.Uri.AbsoluteUri), ignoreCase:=True)
         HashTableAddOrUpdate(HTKey.MethodOfLink, MethodOfLink.IP)
-        client = setRemoteAccess.Invoke(Nothing, {2, HeadOfficeUrl})
+        client = Site.CallModule("SetRemoteAccess", 2, HeadOfficeUrl)
         Assert.Equal(HeadOfficeUrl, CStr(client.Endpoint.Address.Uri.AbsoluteUri))
     End Sub
 End Class

@@ -64,7 +64,7 @@ Public Class FtpTests
     End Function
 
     Private Shared Sub AddOutbox(ByVal site As Site, ByVal id As Integer)
-        site.Exec("INSERT INTO OutBoxData (ID, OutBoxXML, LocationID) VALUES (@p0, @p1, 1)", id, "<Sql GUID=""" & Guid & """ Version=""1.0001""><Insert Table=""UserMaster""><UserID>" & (id + 10) & "</UserID></Insert></Sql>")
+        site.AddOutbox(id, "<Sql GUID=""" & Guid & """ Version=""1.0001""><Insert Table=""UserMaster""><UserID>" & (id + 10) & "</UserID></Insert></Sql>", 1)
     End Sub
 
     Private Function ServerFiles(ByVal folder As String) As String()
@@ -145,7 +145,7 @@ Public Class FtpTests
             HashTableAddOrUpdate(kv.Key, kv.Value)
         Next
         Dim sessions = ftp.Log.Split({"session opened"}, StringSplitOptions.None).Length
-        Assert.False(GetType(FrmTransfer).Assembly.GetType("BraviRia.MdlDataSendReceive").GetMethod("UploadFile").Invoke(Nothing, Nothing))
+        Assert.False(Site.CallModule("UploadFile"))
         Assert.Equal(sessions, ftp.Log.Split({"session opened"}, StringSplitOptions.None).Length)
         Assert.True(File.Exists(Path.Combine(export, "HeadOffice", "From_2_To_1_Time_1_host_mac.zip")))
     End Sub

@@ -131,7 +131,7 @@ Public Class MailTests
         site.AddLocation(1, "HeadOffice")
         servers.Account(site, 2, "branch")
         For id = 11 To 13
-            site.Exec("INSERT INTO OutBoxData (ID, OutBoxXML, LocationID) VALUES (@p0, @p1, 1)", id, Row(id))
+            site.AddOutbox(id, Row(id), 1)
         Next
         Return site
     End Function
@@ -144,10 +144,6 @@ Public Class MailTests
         Return site
     End Function
 
-    Private Shared Function Count(ByVal site As Site, ByVal sql As String) As Integer
-        Return CInt(site.Scalar(sql))
-    End Function
-
     <Fact>
     Public Sub EmailSendMailsEachZipToTheLocationAddress()
         Using site = Branch("mailsend")
@@ -156,7 +152,7 @@ Public Class MailTests
             site.Start("start")
             Assert.True(Site.WaitFor(Function() servers.Files("head").Length = 2, 60))
             Assert.True(Site.WaitFor(Function() Directory.GetFiles(Path.Combine(site.Folder, "Export"), "*", SearchOption.AllDirectories).Length = 0, 10))
-            Assert.Equal(3, Count(site, "SELECT COUNT(*) FROM OutBoxData WHERE IsUploaded = 1"))
+            Assert.Equal(3, site.Count("OutBoxData WHERE IsUploaded = 1"))
             Dim entries As New List(Of Integer)
             For Each message In servers.Mailbox("head")
                 Assert.Equal(MailServers.Address("branch"), message.From.Mailboxes.Single().Address)
@@ -190,7 +186,7 @@ Public Class MailTests
         Using site = HeadOffice("mailreceive")
             servers.Deliver("head", Attached("From_2_To_1_Time_1215_host_MAC.zip", 21, 22))
             site.Start("start")
-            Assert.True(Site.WaitFor(Function() Count(site, "SELECT COUNT(*) FROM InboxData") = 2, 60))
+            Assert.True(Site.WaitFor(Function() site.Count("InboxData") = 2, 60))
             Assert.Equal(Row(21), site.Scalar("SELECT InboxXML FROM InboxData WHERE ID = 21"))
             Assert.Empty(servers.Files("head"))
             Assert.Empty(Directory.GetFiles(Path.Combine(site.Folder, "Import")))
@@ -206,7 +202,7 @@ Public Class MailTests
             Assert.True(Site.WaitFor(Function() servers.Files("head").Length = 0, 60))
             Assert.True(site.WaitForLog("Sending thread started"))
             Threading.Thread.Sleep(3000)
-            Assert.Equal(0, Count(site, "SELECT COUNT(*) FROM InboxData"))
+            Assert.Equal(0, site.Count("InboxData"))
             Assert.False(File.Exists(Path.Combine(site.Folder, "Import", "report.zip")))
         End Using
     End Sub
@@ -220,7 +216,7 @@ Public Class MailTests
             Assert.True(site.WaitForLog("Sending thread started"))
             Assert.True(Site.WaitFor(Function() site.Log.Split({"Error connecting to the POP server"}, StringSplitOptions.None).Length > 2, 30))
             Assert.Single(servers.Files("head"))
-            Assert.Equal(0, Count(site, "SELECT COUNT(*) FROM InboxData"))
+            Assert.Equal(0, site.Count("InboxData"))
         End Using
     End Sub
 End Class

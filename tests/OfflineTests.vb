@@ -30,11 +30,6 @@ Public Class OfflineTests
         End Using
     End Sub
 
-    ''' <summary>A member of the module that sends and receives (a Friend module of BraviRia).</summary>
-    Private Shared Function Member(ByVal name As String, ByVal ParamArray args As Object()) As Object
-        Return GetType(FrmTransfer).Assembly.GetType("BraviRia.MdlDataSendReceive").GetMethod(name).Invoke(Nothing, args)
-    End Function
-
     ''' <summary>The branch's settings as the start leaves them, for calls in this process.</summary>
     Private Shared Function InProcess(ByVal site As Site, Optional ByVal localGuid As String = G) As String()
         Dim folders = Branch(site)
@@ -100,7 +95,7 @@ Public Class OfflineTests
         Using site As New Site("guid")
             Dim file = Path.Combine(InProcess(site, localGuid)(1), "From_1_To_2_Id_21_Time_1.xml")
             IO.File.WriteAllText(file, Sql(fileGuid, "1.0001"))
-            Member("ImportToDisc")
+            Site.CallModule("ImportToDisc")
             Assert.Equal(If(stored, 1, 0), CInt(site.Scalar("SELECT COUNT(*) FROM InboxData WHERE ID = 21")))
             Assert.False(IO.File.Exists(file))
         End Using
@@ -114,7 +109,7 @@ Public Class OfflineTests
     Public Sub ImportChecksTheVersion(ByVal version As String, ByVal change As String, ByVal storedVersion As String)
         Using site As New Site("version")
             IO.File.WriteAllText(Path.Combine(InProcess(site)(1), "From_1_To_2_Id_22_Time_1.xml"), Sql(G, version, change))
-            Member("ImportToDisc")
+            Site.CallModule("ImportToDisc")
             Dim xml = site.Scalar("SELECT InboxXML FROM InboxData WHERE ID = 22")
             Assert.Equal(storedVersion, If(xml Is Nothing, Nothing, XElement.Parse(xml).@Version))
         End Using
@@ -128,7 +123,7 @@ Public Class OfflineTests
             Dim import = InProcess(site)(1)
             Dim zip = Path.Combine(site.Folder, "From_1_To_2_Time_1_pc_mac.zip")
             MakeZip(zip, entry, Sql(G, "1.0001"))
-            Assert.Equal(extracted, Member("UnZipFiles", zip, import & "\"))
+            Assert.Equal(extracted, Site.CallModule("UnZipFiles", zip, import & "\"))
             Assert.Equal(extracted, File.Exists(Path.Combine(import, "From_1_To_2_Id_23_Time_1.xml")))
         End Using
     End Sub
@@ -139,7 +134,7 @@ Public Class OfflineTests
         Using site As New Site("emptysql")
             Dim export = InProcess(site)(0)
             site.Exec("INSERT INTO OutBoxData (ID, OutBoxXML, LocationID) VALUES (4, ' <SQL /> ', 1), (5, '<Sql></Sql>', 1)")
-            Member("SendOutBoxData")
+            Site.CallModule("SendOutBoxData")
             Assert.Equal(5, CInt(site.Scalar("SELECT ID FROM OutBoxData WHERE IsUploaded = 1")))
             Assert.Equal(1, CInt(site.Scalar("SELECT COUNT(*) FROM OutBoxData")))
             Assert.Single(Directory.GetFiles(export, "From_2_To_1_*.zip", SearchOption.AllDirectories))
@@ -152,6 +147,6 @@ Public Class OfflineTests
     <InlineData("/tmp/Import\From_1_To_2_Id_7_Time_1215.xml", 5, "7")>
     <InlineData("/tmp/my_import/From_1_To_2_Id_7_Time_1215.xml", 5, "Id")>
     Public Sub ParseRemoteFileCountsPartsAlongThePath(ByVal file As String, ByVal position As Integer, ByVal part As String)
-        Assert.Equal(part, Member("ParseRemoteFile", file, position))
+        Assert.Equal(part, Site.CallModule("ParseRemoteFile", file, position))
     End Sub
 End Class

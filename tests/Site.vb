@@ -61,6 +61,20 @@ Public Class Site
         Return New SqlDatabase(ConnectionString).ExecuteScalar(CommandType.Text, sql)
     End Function
 
+    ''' <summary>The number of rows "FROM" the text names.</summary>
+    Public Function Count(ByVal fromText As String) As Integer
+        Return CInt(Scalar("SELECT COUNT(*) FROM " & fromText))
+    End Function
+
+    Public Sub AddOutbox(ByVal id As Integer, ByVal xml As String, ByVal locationId As Integer)
+        Exec("INSERT INTO OutBoxData (ID, OutBoxXML, LocationID) VALUES (@p0, @p1, @p2)", id, xml, locationId)
+    End Sub
+
+    ''' <summary>Calls a member of BraviRia's send and receive module (a Friend module) in this process.</summary>
+    Public Shared Function CallModule(ByVal name As String, ByVal ParamArray args As Object()) As Object
+        Return GetType(BraviRia.FrmTransfer).Assembly.GetType("BraviRia.MdlDataSendReceive").GetMethod(name).Invoke(Nothing, args)
+    End Function
+
     ''' <summary>Sets an appSettings value in the config beside the exe.</summary>
     Public Sub SetSetting(ByVal key As String, ByVal value As String)
         Dim doc = XDocument.Load(ConfigFile)
