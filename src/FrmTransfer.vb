@@ -119,7 +119,7 @@ Public Class FrmTransfer
 
                 If (MLDBVersion = 8.0006) Then
                 ElseIf (MLDBVersion < 8.0006) Then
-                    ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, "Update Server Set MLExeVersion=" & 8.0006)
+                    ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, "Update Server Set MLExeVersion=8.0006")
                 ElseIf MLDBVersion > 8.0006 Then
                     logger.Log(My.Resources.BraviRia.MLCannotStart & " : " & 8.0006 & My.Resources.BraviRia.DBMLVersion & " : " & MLDBVersion, LogType.Sync)
                     End

@@ -158,6 +158,7 @@ Module MdlDataSendReceive
                     AttachFile = foundFiles.Item(i)
                     LocId = ParseRemoteFile(foundFiles.Item(i), 3)
                     ds = clsDataAccess.ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, "Select EmailAddress,LocationName From LocationMaster where LocationID=" & LocId)
+                    ToMailID = ""
                     If ds.Tables(0).Rows.Count > 0 Then
                         ToMailID = ds.Tables(0).Rows(0)("EmailAddress").ToString
                         LocName = ds.Tables(0).Rows(0)("LocationName").ToString
@@ -186,7 +187,7 @@ Module MdlDataSendReceive
                     End If
                 Next
             Catch ex As Exception
-
+                logger.Log(My.Resources.BraviRia.ErrorSendingEmails + ": " + ex.Message, LogType.Sync)
             End Try
         End If
         Return RetVal
@@ -425,19 +426,20 @@ Module MdlDataSendReceive
             FileName = "From_" & CurrentLocationcode & "_" & "To_" & ToLocationID.ToString + "_Id_" & OutBoxID & "_Time_" & CurrentDT + ".xml"
             Dim FolderRights As New System.Security.AccessControl.DirectorySecurity
             ' Add the FileSystemAccessRule to the security settings. 
-            FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
+            FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule(New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.CreatorOwnerSid, Nothing), System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
 
             Dim LocFile As String = GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & ToLocationName & "\" & FileName
             If My.Computer.FileSystem.DirectoryExists(GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & ToLocationName & "\") = False Then
                 ' Create the Directory if it does not exist.
                 IO.Directory.CreateDirectory(GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & ToLocationName & "\", FolderRights)
             End If
-            Dim FS As New FileStream(LocFile, FileMode.Create, FileAccess.Write)
-            Dim Str As New StreamWriter(FS)
-            Str.BaseStream.Seek(0, SeekOrigin.End)
-            Str.WriteLine(Drow("OutBoxXml"))
-            Str.Flush()
-            Str.Close()
+            Using FS As New FileStream(LocFile, FileMode.Create, FileAccess.Write)
+                Dim Str As New StreamWriter(FS)
+                Str.BaseStream.Seek(0, SeekOrigin.End)
+                Str.WriteLine(Drow("OutBoxXml"))
+                Str.Flush()
+                Str.Close()
+            End Using
             ExportFromDisc = True
             list2.Clear()
             clsUtility.AddInputParameter(list2, "rowid", OutBoxID)
@@ -467,7 +469,7 @@ Module MdlDataSendReceive
         Try
             Dim FolderRights As New System.Security.AccessControl.DirectorySecurity
             ' Add the FileSystemAccessRule to the security settings. 
-            FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule("Everyone", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
+            FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule(New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.CreatorOwnerSid, Nothing), System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
 
             If My.Computer.FileSystem.DirectoryExists(ImportPath) = False Then
                 ' Create the Directory if it does not exist.
@@ -505,7 +507,7 @@ Module MdlDataSendReceive
                     ElseIf Not LocElement.Attribute("Version").Value Is Nothing AndAlso Val(LocElement.Attribute("Version").Value) < 2.0122 AndAlso LocElement.Attribute("Version").Value < DBVersion Then
 
                         If ((LocStr.ToLower.Contains("insert") Or LocStr.ToLower.Contains("update")) = False) And LocStr.ToLower.Contains("delete") Then
-                            LocStr = LocStr.Replace(LocElement.Attribute("Version").Value, DBVersion)
+                            LocStr = LocStr.Replace("Version=""" & LocElement.Attribute("Version").Value & """", "Version=""" & DBVersion & """")
                             If SaveInbox(LocStr, ServerSentDateTime, 0) = True Then
                                 System.IO.File.Delete(LocFiles.Item(i))
                             End If
@@ -1006,6 +1008,7 @@ Module MdlDataSendReceive
                         End Try
                         logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + My.Resources.BraviRia.FileNotAccessable & GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name, LogType.Sync)
                     Else
+                        FrmTransfer.Zip1.Reset()
                         logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + ex.Message, LogType.Sync)
                     End If
                 End Try
@@ -1095,8 +1098,11 @@ Module MdlDataSendReceive
                                 End Try
                                 logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + My.Resources.BraviRia.FileNotAccessable & " " & GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name, LogType.Sync)
                             Else
+                                FrmTransfer.Zip1.Reset()
                                 logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + ex.Message, LogType.Sync)
                             End If
+                            ' The files stay for the next run: trying them again now would never end.
+                            RunningLoop = False
 
                         End Try
                     Else
@@ -1202,7 +1208,7 @@ Module MdlDataSendReceive
                             End If
                             logger.Log(My.Resources.BraviRia.CheckFTPNetwork, LogType.Sync)
                         Catch ex As Exception
-
+                            logger.Log(My.Resources.BraviRia.ErrorUploadingData + ": " + ex.Message, LogType.Sync)
                         End Try
                     End If
                 Next
@@ -1277,6 +1283,7 @@ Module MdlDataSendReceive
             End If
 
         Catch ex As Exception
+            logger.Log(ex.Message, LogType.Sync)
         End Try
     End Sub
     Public Sub MimeDecode(ByVal EntityHeaders As String, ByVal Entity As String)

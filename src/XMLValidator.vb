@@ -73,8 +73,7 @@ Public Class XMLValidator
                 If bDelete Then
                     Exit Select
                 End If
-                ' Both sides are whole-number sums from ReturnField, so fractional differences are
-                ' lost. For example, bill 100 against payment Amount 120 and ReturnAmount 20 gives
+                ' For example, bill 100 against payment Amount 120 and ReturnAmount 20 gives
                 ' 100 = 120 - 20 and passes.
                 If ReturnField(xElementTrans, "SaleHeader", "BillAmount") <> ReturnField(xElementTrans, "SalePayment", "Amount") - ReturnField(xElementTrans, "SalePayment", "ReturnAmount") Then
                     Throw New Exception("Payment not Tally with Bil Amount")
@@ -92,7 +91,7 @@ Public Class XMLValidator
                 If bDelete Then
                     Exit Select
                 End If
-                If ReturnField(xElementTrans, "SaleHeaderReturn", "BillAmount") <> ReturnField(xElementTrans, "SalePaymentReturn", "Amount") - ReturnField(xElementTrans, "SalePaymentReturn", "ReturnAmount") Then
+                If ReturnField(xElementTrans, "SaleReturnHeader", "BillAmount") <> ReturnField(xElementTrans, "SaleReturnPayment", "Amount") - ReturnField(xElementTrans, "SaleReturnPayment", "ReturnAmount") Then
                     Throw New Exception("Payment not Tally with Bil Amount")
                 End If
         End Select
@@ -126,7 +125,7 @@ Public Class XMLValidator
     End Function
     Private Sub ChkFieldExist(ByVal xElement As IEnumerable(Of XElement), ByVal strfieldName As String, ByVal strDisplayString As String)
         Dim xlable As IEnumerable(Of XElement) = xElement.Elements(strfieldName.ToLower)
-        If xlable Is Nothing Then
+        If Not xlable.Any Then
             Throw New Exception("There is no " & strDisplayString & " in the XML")
         End If
     End Sub
@@ -141,11 +140,9 @@ Public Class XMLValidator
             Throw New Exception(strField1DisplayString & " do not match " & strField2DisplayString)
         End If
     End Sub
-    Private Function ReturnField(ByVal xElement As IEnumerable(Of XElement), ByVal strTable As String, ByVal strField As String) As VariantType
+    Private Function ReturnField(ByVal xElement As IEnumerable(Of XElement), ByVal strTable As String, ByVal strField As String) As Decimal
         Dim xElementSales As IEnumerable(Of XElement) = From x As XElement In xElement Where x.Attribute("Table").Value = strTable.ToLower
-        ' Convert.ToInt32 rounds halves to even, so 100.5 gives 100 and 101.5 gives 102. A sum
-        ' outside the Int32 range throws an OverflowException.
-        Dim vRet As VariantType = Convert.ToInt32((From x As XElement In xElementSales.Elements(strField.ToLower) Select Decimal.Parse(x.Value)).Sum())
+        Dim vRet As Decimal = (From x As XElement In xElementSales.Elements(strField.ToLower) Select Decimal.Parse(x.Value)).Sum()
         Return vRet
     End Function
 

@@ -791,7 +791,7 @@ Start:
                 Exit Function
             End If
         End If
-        If Not xElement.Attribute("Version").Value Is Nothing Then
+        If Not xElement.Attribute("Version") Is Nothing Then
             ' Val reads the leading number of the version text. A batch whose version is
             ' numerically below 2.0122 must match DBVersion exactly as text; any higher version
             ' passes here.
@@ -810,8 +810,8 @@ Start:
 #Region "Save Data"
         UpdateLocationData(xElement, False, True, -1)
         ' bshowError is False in this call, so foreign key failures come back in message without
-        ' being logged by SaveData.
-        SysncDataToLocal = SaveData(clientSave, True, message, xElement, False,,,,,,,, True, False, False, 600, 1, False, True, False, False, False, True, iPriority)
+        ' being logged by SaveData. The element goes by value, kept for the fetch and the restart.
+        SysncDataToLocal = SaveData(clientSave, True, message, (xElement), False,,,,,,,, True, False, False, 600, 1, False, True, False, False, False, True, iPriority)
 #End Region
         If SysncDataToLocal = False Then
             ' Connection and endpoint failures wait five minutes (5 * 1000 * 60 = 300000 ms) and
@@ -1057,6 +1057,7 @@ LASTIF:
             clientSave.Abort()
             message = ex.Message
             UpdateUser = False
+            Exit Function
         End Try
         If ds.Tables(0).Rows.Count > 0 Then
             message = ""
@@ -1187,7 +1188,7 @@ Start:
                     Else
                         logger.Log(message, LogType.Sync)
 
-                        logger.Log(xElement.ToString, LogType.Sync)
+                        logger.Log(strXML, LogType.Sync)
 
                         If isResponse > 0 Then
                             xElement = Nothing
@@ -1201,12 +1202,15 @@ Start:
                     End If
                 End If
             End If
-' Every path that does not exit early reaches LAST, which rebuilds xElement from Nothing with a
-' delete of this outbox row. The return value is the result of that local delete.
+' Every path that does not exit early reaches LAST. After a send it builds the delete of this outbox
+' row; after a failure it applies the delete or IsResponse increment built above. The return value
+' is the result of that local change.
 LAST:
-            xElement = Nothing
-            UpdateLocationData(xElement, True, True, -1)
-            clsXmlUtility.AddXmlForQuery(xElement, "Delete From Outboxdata where ID=" & OutBoxID)
+            If SaveDataToRemoteLocation = True Then
+                xElement = Nothing
+                UpdateLocationData(xElement, True, True, -1)
+                clsXmlUtility.AddXmlForQuery(xElement, "Delete From Outboxdata where ID=" & OutBoxID)
+            End If
             SaveDataToRemoteLocation = InsertUpdateDelete(xElement, False,,,,,,,,, False, False,, False, 1)
 
         Catch ex As Exception

@@ -261,8 +261,12 @@ Public Class clsXmlUtility
         cmd = New SqlCommand(strSQL.ToString(), conn)
         cmd.Parameters.AddWithValue("@SerialNumber", dblSerialNumber)
 
-        result = cmd.ExecuteScalar()
-        conn.Close()
+        Try
+            Dim total As Object = cmd.ExecuteScalar()
+            If Not IsDBNull(total) Then result = total
+        Finally
+            conn.Close()
+        End Try
         Return result
     End Function
     Public Shared Sub SaveDataToInbox(ByVal iCurrentLocationID As Integer, ByVal strXML As String, ByVal iOutboxID As Double, ByVal iFromLocationID As Integer)
@@ -336,6 +340,7 @@ Public Class clsXmlUtility
         Catch exSQL As SqlException
             sqlTrans.Rollback("MyTransaction")
             SqlContext.Pipe.Send("Error" & exSQL.Message)
+            Throw
         Finally
             If SQLConnection IsNot Nothing Then
                 SQLConnection.Close()
@@ -365,7 +370,7 @@ Public Class clsXmlUtility
             Dim sqlCommand As SqlCommand = Nothing
             For Each xte As XElement In xRoot.Elements
                 Dim headerString As New StringBuilder()
-                tableName = xte.Attribute("Table").Value
+                tableName = xte.@Table
                 Select Case xte.Name.LocalName.ToLower()
                     Case "insert"
                         ' Set Table Name.
@@ -383,7 +388,7 @@ Public Class clsXmlUtility
                                     tHash.Add(xte.Attribute("KeyName").Value, strID)
                                 End If
                                 xte.Attribute("IDColumnName").Remove()
-                                xte.Attribute("KeyName").Remove()
+                                xte.Attributes("KeyName").Remove()
                                 xte.Attribute("GenerateID").Remove()
                                 xte.Attribute("NoOfChar").Remove()
                                 xte.Attribute("Base").Remove()
@@ -396,7 +401,7 @@ Public Class clsXmlUtility
                                 End If
                                 If Not xte.Attributes("GenID8Remote").Any Then
                                     xte.Attribute("IDColumnName").Remove()
-                                    xte.Attribute("KeyName").Remove()
+                                    xte.Attributes("KeyName").Remove()
                                     xte.Attribute("GenerateID").Remove()
                                 End If
                                 IDColumnName = ""
@@ -412,7 +417,7 @@ Public Class clsXmlUtility
                                 tHash.Add(xte.Attribute("KeyName").Value, strProductChildId.Substring(0, 4))
                             End If
                             xte.Attribute("IDColumnName").Remove()
-                            xte.Attribute("KeyName").Remove()
+                            xte.Attributes("KeyName").Remove()
                             xte.Attribute("GenerateChildID").Remove()
                             xte.Attribute("NoOfChar").Remove()
                             xte.Attribute("Base").Remove()
@@ -473,6 +478,7 @@ Public Class clsXmlUtility
                         End If
 
                     Case "update"
+                        flgUpdateUsed = False
                         If bFromFrontEnd Then
                             headerString.Append("UPDATE " + tableName + " " + GetUpdateCommand(xte, "") + ";")
                         Else
@@ -517,8 +523,8 @@ Public Class clsXmlUtility
                         sqlCommand.CommandType = CommandType.StoredProcedure
                         sqlCommand.CommandText = tableName
                     Case "sql"
-                        sqlCommand.CommandType = CommandType.Text
-                        sqlCommand.CommandText = xRoot.Value
+                        sqlCommand = New SqlCommand(xte.Value, SQLConnection)
+                        sqlCommand.Transaction = sqlTrans
                         sqlCommand.ExecuteNonQuery()
                 End Select
                 previousTable = tableName
@@ -539,6 +545,7 @@ Public Class clsXmlUtility
         Catch exSQL As SqlException
             sqlTrans.Rollback("MyTransaction")
             SqlContext.Pipe.Send("Error" & exSQL.Message)
+            Throw
         Finally
             If Not (SQLConnection Is Nothing) Then
                 SQLConnection.Close()
@@ -937,7 +944,7 @@ Public Class clsXmlUtility
         ' The return value of ASD is a double in which,
         ' The integer part represents the primary number and
         ' The fractional part represents the location in the form of 234.0323 wherein 0323 represents locationid
-        dblSerialNumber = iLastNumber + ("." & strLocationID)
+        dblSerialNumber = iLastNumber + Val("." & strLocationID)
         Return dblSerialNumber
     End Function
 
@@ -967,11 +974,11 @@ Public Class clsXmlUtility
         Dim strWhere As String = ""
         Select Case strFormatType
             Case "Yearly"
-                strWhere = "Year(VoucherDate) = Year('" & CStr(dtVoucherDate) & "')"
+                strWhere = "Year(VoucherDate) = Year(@VoucherDate)"
             Case "Monthly"
-                strWhere = "Month(VoucherDate) = Month('" & CStr(dtVoucherDate) & "') AND Year(VoucherDate) = Year('" & CStr(dtVoucherDate) & "')"
+                strWhere = "Month(VoucherDate) = Month(@VoucherDate) AND Year(VoucherDate) = Year(@VoucherDate)"
             Case "Daily"
-                strWhere = "CONVERT(Char(10), VoucherDate, 101) = CONVERT(char(10), convert(datetime, '" & CStr(dtVoucherDate) & "'), 101) "
+                strWhere = "CONVERT(Char(10), VoucherDate, 101) = CONVERT(char(10), @VoucherDate, 101) "
         End Select
 
         strSQLStr = New StringBuilder()
@@ -980,6 +987,7 @@ Public Class clsXmlUtility
                     ") OR VCHIDYMD = @VchYMD) AND VoucherID = " & CStr(iVoucherID))
         cmd = New SqlCommand(strSQLStr.ToString, SQLConnection)
         cmd.Parameters.AddWithValue("@VchYMD", If(strYMD, ""))
+        cmd.Parameters.AddWithValue("@VoucherDate", dtVoucherDate)
         cmd.Transaction = mytransaction
         iMemoNumber = cmd.ExecuteScalar + 1
 

@@ -74,11 +74,11 @@ Public Module mdlStandard
     Public key As New System.Security.Cryptography.DESCryptoServiceProvider
     Public Const LOCALE_SSHORTDATE As Integer = &H1F
     Public Declare Function GetLocaleInfo Lib "kernel32" Alias _
-         "GetLocaleInfoA" (ByVal lLocale As Long, ByVal lLocaleType As Long, ByVal sLCData As String, ByVal lBufferLength As Long) As Long
+         "GetLocaleInfoA" (ByVal lLocale As Integer, ByVal lLocaleType As Integer, ByVal sLCData As String, ByVal lBufferLength As Integer) As Integer
 
     Public Const LOCALE_USER_DEFAULT As Long = &H400&
-    Public Declare Function GetSystemDefaultLCID Lib "kernel32" () As Long
-    Private Declare Function SetLocaleInfo Lib "kernel32" Alias "SetLocaleInfoA" (ByVal Locale As Long, ByVal LCType As Long, ByVal lpLCData As String) As Boolean
+    Public Declare Function GetSystemDefaultLCID Lib "kernel32" () As Integer
+    Private Declare Function SetLocaleInfo Lib "kernel32" Alias "SetLocaleInfoA" (ByVal Locale As Integer, ByVal LCType As Integer, ByVal lpLCData As String) As Boolean
 
     Private Const WM_SETTINGCHANGE As Integer = &H1A
     Private Const HWND_BROADCAST As Long = &HFFFF&
@@ -1540,6 +1540,7 @@ Public Module mdlStandard
 #End Region
 
         rsTemp.Clear()
+        ReturnNextNumber = clsXmlUtility.ReturnNewNumber(strNextNumber, iBaseNumber)
 
     End Function
 
@@ -1615,9 +1616,9 @@ lblerror:
 
         Dim strRetVal As String = ""
 
-        strRetVal = Replace(strRetVal, "!", "")
+        strRetVal = Replace(strUserInput, "!", "")
 
-        strRetVal = Replace(strUserInput, "~", "")
+        strRetVal = Replace(strRetVal, "~", "")
         strRetVal = Replace(strRetVal, ";", "")
         strRetVal = Replace(strRetVal, """", "")
         strRetVal = Replace(strRetVal, vbCrLf, " ")
@@ -1905,10 +1906,10 @@ lblerror:
 
         IsIP = False
         On Error GoTo lblerr
-        If TestAddress.Substring(1, 1) = "." Or TestAddress.Substring(1, 1) = ":" Then Exit Function
-        If TestAddress.Substring(TestAddress.Length, 1) = "." Then Exit Function
+        If TestAddress.Substring(0, 1) = "." Or TestAddress.Substring(0, 1) = ":" Then Exit Function
+        If TestAddress.Substring(TestAddress.Length - 1, 1) = "." Then Exit Function
 
-        For n = 1 To TestAddress.Length
+        For n = 0 To TestAddress.Length - 1
             tVal = TestAddress.Substring(n, 1)
             If tVal <> "." Then
                 tAsc = Asc(tVal)
@@ -2229,12 +2230,23 @@ err__rgb2Hex:
             Using sr = New GZipStream(ms, CompressionMode.Decompress)
                 Dim mstream As New MemoryStream()
                 sr.CopyTo(mstream)
-                Dim f As IFormatter = New BinaryFormatter()
+                Dim f As IFormatter = New BinaryFormatter() With {.Binder = New DataSetBinder()}
                 mstream.Position = 0
                 Return DirectCast(f.Deserialize(mstream), DataSet)
             End Using
         End Using
     End Function
+
+    ''' <summary>Lets the formatter make only the types a DataSet is written with: those of System.Data and its Version.</summary>
+    Private Class DataSetBinder
+        Inherits SerializationBinder
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim t As Type = If(typeName = GetType(Version).FullName, GetType(Version), GetType(DataSet).Assembly.GetType(typeName))
+            If t Is Nothing Then Throw New SerializationException("Type not allowed in a data set: " & typeName)
+            Return t
+        End Function
+    End Class
 
     ''Retrives Registry Key Value by taking HKEY, Key Path and Value Name as Input.
     Public Function GetRegValue(ByVal Hive As RegistryHive, ByVal Key As String, ByVal ValueName As String, Optional ByRef ErrInfo As String = "") As String
@@ -2265,7 +2277,9 @@ err__rgb2Hex:
                 oRet = rkKey.GetValue(ValueName)
             End If
         Catch ex As Exception
+            ErrInfo = ex.Message
         Finally
+            If Not rkKey Is Nothing Then rkKey.Close()
         End Try
 
 
@@ -2367,7 +2381,7 @@ err__rgb2Hex:
             Next m1
             Return mMacAddress
         Catch ex As Exception
-            Return ex.Message
+            Return ""
         End Try
 
     End Function
@@ -2665,6 +2679,7 @@ err__rgb2Hex:
             Return arrIsComputed
         Catch ex As Exception
         End Try
+        Return arrIsComputed
     End Function
 
     Private Function CreateOutBoxXMLForDependency(ByVal tableName As List(Of String), ByVal rstemp As DataSet) As XElement
@@ -2724,7 +2739,7 @@ err__rgb2Hex:
                     ColumnValues = "LayoutID = " & rstemp.Tables(i).Rows(iRow)("LayoutID").ToString & " And Position= " & rstemp.Tables(i).Rows(iRow)("Position").ToString & " And TableName= '" & rstemp.Tables(i).Rows(iRow)("TableName").ToString & "'"
 
                 ElseIf ColumnValues = "" And tableName(i) = "DataSendChild" Then
-                    ColumnValues = "DataSendID = " & rstemp.Tables(i).Rows(iRow)("DataSendID").ToString & " And DataID = " & rstemp.Tables(i).Rows(iRow)("DatadID").ToString & " And LocationID = '" & rstemp.Tables(i).Rows(iRow)("LocationID").ToString & "'"
+                    ColumnValues = "DataSendID = " & rstemp.Tables(i).Rows(iRow)("DataSendID").ToString & " And DataID = " & rstemp.Tables(i).Rows(iRow)("DataID").ToString & " And LocationID = '" & rstemp.Tables(i).Rows(iRow)("LocationID").ToString & "'"
 
                 ElseIf ColumnValues = "" And tableName(i) = "CustomerFeedback" Then
                     ColumnValues = "FeedbackID = " & rstemp.Tables(i).Rows(iRow)("FeedbackID").ToString

@@ -148,6 +148,16 @@ Public Class DataServiceTests
         End Using
     End Sub
 
+    ''' <summary>A batch head office refuses is kept the first time, marked for one more try.</summary>
+    <Fact>
+    Public Sub RefusedBatchIsKeptForOneMoreTry()
+        Using pair As New Pair()
+            pair.Branch.AddOutbox(1, InsertUser(2, "clerk").Replace("usermaster", "nosuchtable"), 1)
+            pair.Run("Total data sent IP: 1")
+            Assert.Equal(1L, pair.Branch.Scalar("SELECT IsResponse FROM OutBoxData WHERE ID = 1"))
+        End Using
+    End Sub
+
     ''' <summary>An empty batch is deleted unsent at the branch and, when received, at head office.</summary>
     <Fact>
     Public Sub EmptyBatchesAreDeleted()
@@ -160,7 +170,7 @@ Public Class DataServiceTests
         End Using
     End Sub
 
-    ''' <summary>Called in this process: the local service (this test assembly's config) holds the row, head office is not there.</summary>
+    ''' <summary>Called in this process: the local service (this test assembly's config) holds the row, head office is not there: the row stays, and the user is not fetched.</summary>
     <Fact>
     Public Sub UnreachableHeadOfficeKeepsTheOutboxRow()
         Using site As New Site("local")
@@ -174,6 +184,9 @@ Public Class DataServiceTests
                 Assert.False(clsDataAccess.SaveDataToRemoteLocation(InsertUser(2, "clerk"), 1, 1, 0, rdsError, False))
                 Assert.True(rdsError)
                 Assert.Equal(1L, site.Scalar("SELECT COUNT(*) FROM OutBoxData"))
+                Dim message As String = ""
+                Assert.False(clsDataAccess.UpdateUser(message))
+                Assert.NotEqual("", message)
             Finally
                 service.Kill()
             End Try

@@ -181,6 +181,24 @@ Public Class MailTests
         End Using
     End Sub
 
+    ''' <summary>A zip for a location with no row is kept, not mailed to the address of the zip before it.</summary>
+    <Fact>
+    Public Sub EmailSendKeepsTheZipOfAnUnknownLocation()
+        Using site = Branch("mailunknown")
+            site.Exec("DELETE FROM OutBoxData")
+            site.Exec("UPDATE LocationMaster SET EmailAddress = @p0 WHERE LocationID = 1", MailServers.Address("head"))
+            Dim export = Path.Combine(site.Folder, "Export"), stray = Path.Combine(site.Folder, "Export", "Gone", "From_2_To_9_Time_1_pc_mac.zip")
+            Directory.CreateDirectory(Path.GetDirectoryName(stray))
+            OfflineTests.MakeZip(Path.Combine(export, "From_2_To_1_Time_1_pc_mac.zip"), "From_2_To_1_Id_5_Time_1.xml", Row(5))
+            OfflineTests.MakeZip(stray, "From_2_To_9_Id_6_Time_1.xml", Row(6))
+            site.Start("start")
+            Assert.True(Site.WaitFor(Function() servers.Files("head").Length = 1, 60))
+            Threading.Thread.Sleep(3000)
+            Assert.Single(servers.Files("head"))
+            Assert.True(File.Exists(stray))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub EmailReceiveImportsTheAttachedRowsAndDeletesTheMessages()
         Using site = HeadOffice("mailreceive")

@@ -20,7 +20,7 @@ Public Class OfflineTests
         Return folders
     End Function
 
-    Private Shared Sub MakeZip(ByVal file As String, ByVal ParamArray entries As String())
+    Friend Shared Sub MakeZip(ByVal file As String, ByVal ParamArray entries As String())
         Using z = ZipFile.Open(file, ZipArchiveMode.Create)
             For i = 0 To entries.Length - 1 Step 2
                 Using w As New StreamWriter(z.CreateEntry(entries(i)).Open())
@@ -125,6 +125,26 @@ Public Class OfflineTests
             MakeZip(zip, entry, Sql(G, "1.0001"))
             Assert.Equal(extracted, Site.CallModule("UnZipFiles", zip, import & "\"))
             Assert.Equal(extracted, File.Exists(Path.Combine(import, "From_1_To_2_Id_23_Time_1.xml")))
+        End Using
+    End Sub
+
+    ''' <summary>A folder whose files cannot be zipped is left for a later run, and the next folder's zip holds its own files only.</summary>
+    <Theory>
+    <InlineData("CreateZipFile")>
+    <InlineData("CreateAttachment")>
+    Public Sub ZipFailureInOneFolderLeavesTheNextFolderWhole(ByVal method As String)
+        Using site As New Site("zipfail")
+            Dim export = InProcess(site)(0)
+            Directory.CreateDirectory(Path.Combine(export, "Gone"))
+            Diagnostics.Process.Start("ln", "-s /nonexistent " & Path.Combine(export, "Gone", "From_2_To_3_Id_4_Time_1.xml")).WaitForExit()
+            Directory.CreateDirectory(Path.Combine(export, "HeadOffice"))
+            File.WriteAllText(Path.Combine(export, "HeadOffice", "From_2_To_1_Id_5_Time_1.xml"), Sql(G, "1.0001"))
+            Dim zipping As New Threading.Thread(Sub() Site.CallModule(method)) With {.IsBackground = True}
+            zipping.Start()
+            Assert.True(zipping.Join(30000))
+            Using z = ZipFile.OpenRead(Directory.GetFiles(Path.Combine(export, "HeadOffice")).Single())
+                Assert.Equal({"From_2_To_1_Id_5_Time_1.xml"}, z.Entries.Select(Function(e) e.Name))
+            End Using
         End Using
     End Sub
 
