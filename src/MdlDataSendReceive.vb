@@ -1000,15 +1000,14 @@ Module MdlDataSendReceive
                         FrmTransfer.Zip1.Reset()
                     End If
                 Catch ex As Exception
+                    FrmTransfer.Zip1.Reset()
                     If ex.Message.Contains("Could not open file for read") Or ex.Message.Contains("Access to the path") Then
-                        FrmTransfer.Zip1.Reset()
                         Try
                             My.Computer.FileSystem.DeleteFile(GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name & "\" & ZipFileName)
                         Catch exe As Exception
                         End Try
                         logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + My.Resources.BraviRia.FileNotAccessable & GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name, LogType.Sync)
                     Else
-                        FrmTransfer.Zip1.Reset()
                         logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + ex.Message, LogType.Sync)
                     End If
                 End Try
@@ -1090,15 +1089,14 @@ Module MdlDataSendReceive
                                 FrmTransfer.Zip1.Reset()
                             End If
                         Catch ex As Exception
+                            FrmTransfer.Zip1.Reset()
                             If ex.Message.Contains("Could not open file for read") Or ex.Message.Contains("Access to the path") Then
-                                FrmTransfer.Zip1.Reset()
                                 Try
                                     My.Computer.FileSystem.DeleteFile(GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name & "\" & ZipFileName)
                                 Catch exe As Exception
                                 End Try
                                 logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + My.Resources.BraviRia.FileNotAccessable & " " & GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name, LogType.Sync)
                             Else
-                                FrmTransfer.Zip1.Reset()
                                 logger.Log(My.Resources.BraviRia.ErrorinCreatingZipFile + ": " + ex.Message, LogType.Sync)
                             End If
                             ' The files stay for the next run: trying them again now would never end.
