@@ -117,11 +117,11 @@ Public Class FrmTransfer
                     HashTableAddOrUpdate(HTKey.MLGUID, "")
                 End Try
 
-                If (MLDBVersion = 8.0006) Then
-                ElseIf (MLDBVersion < 8.0006) Then
+                If (MLDBVersion = MLExeVersion) Then
+                ElseIf (MLDBVersion < MLExeVersion) Then
                     ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, "Update Server Set MLExeVersion=8.0006")
-                ElseIf MLDBVersion > 8.0006 Then
-                    logger.Log(My.Resources.BraviRia.MLCannotStart & " : " & 8.0006 & My.Resources.BraviRia.DBMLVersion & " : " & MLDBVersion, LogType.Sync)
+                ElseIf MLDBVersion > MLExeVersion Then
+                    logger.Log(My.Resources.BraviRia.MLCannotStart & " : " & MLExeVersion & My.Resources.BraviRia.DBMLVersion & " : " & MLDBVersion, LogType.Sync)
                     End
                 End If
 
@@ -251,7 +251,7 @@ Public Class FrmTransfer
 
     End Sub
 
-    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerMain.Tick
+    Private Sub TimerMain_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerMain.Tick
         Try
             If TimerOnOff Then
                 TimerSend.Enabled = False
@@ -425,11 +425,11 @@ Public Class FrmTransfer
         Dim MsgCount As Integer
         Dim strLinkURL As String = ""
 
-        Dim IpAddress As String = GLOBAL_HashTable(HTKey.MethodOfLink).ToString
+        Dim strMethodOfLink As String = GLOBAL_HashTable(HTKey.MethodOfLink).ToString
 
         Try
 
-            Select Case IpAddress
+            Select Case strMethodOfLink
                 Case MethodOfLink.EMAIL
 
                     If Pops1.Connected Then
