@@ -131,7 +131,7 @@ Module MdlDataSendReceive
         Dim CurrentDT As String
         Dim ToMailID As String = ""
         Dim ExportPath As String
-        Dim CurrentLocationcode As Integer
+        Dim CurrentLocationID As Integer
         Dim CurrentLocationName As String
         Dim i As Integer
         Dim LocId As Integer
@@ -139,7 +139,7 @@ Module MdlDataSendReceive
         Dim AttachFile As String = ""
         Dim foundFiles As ReadOnlyCollection(Of String)
         ExportPath = GLOBAL_HashTable.Item(HTKey.ExportPath)
-        CurrentLocationcode = GLOBAL_HashTable.Item(HTKey.MLDefaultLocation)
+        CurrentLocationID = GLOBAL_HashTable.Item(HTKey.MLDefaultLocation)
         CurrentLocationName = GLOBAL_HashTable.Item(HTKey.MLCurrentLocationName)
         Dim EntBody As String = ""
         Dim EntSubject As String = ""
@@ -224,10 +224,10 @@ Module MdlDataSendReceive
             If strTo = "" Then
                 Return False
             Else
-                Dim receipt As New MailAddress(strTo)
+                Dim toAddress As New MailAddress(strTo)
                 Dim RowId As String
                 RowId = GLOBAL_HashTable(HTKey.MLDefaultLocation)
-                Dim email As New MailMessage(from, receipt)
+                Dim email As New MailMessage(from, toAddress)
                 email.IsBodyHtml = False
                 strmsgF = MessageText
                 email.Body = strmsgF.Trim()
@@ -252,7 +252,7 @@ Module MdlDataSendReceive
             logger.Log(My.Resources.BraviRia.ErrorSendingEmails + ": " + ex.Message, LogType.Sync)
         End Try
     End Function
-    Public Sub SendReplyEMail(ByVal RowId As String, ByVal receipet As String, ByVal Body As String)
+    Public Sub SendReplyEMail(ByVal RowId As String, ByVal recipient As String, ByVal Body As String)
         Dim strmsgF As String
 
         Try
@@ -281,11 +281,11 @@ Module MdlDataSendReceive
             End If
             mail.DeliveryMethod = SmtpDeliveryMethod.Network
 
-            strTo = receipet
-            Dim receipt As New MailAddress(strTo)
+            strTo = recipient
+            Dim toAddress As New MailAddress(strTo)
             Dim ID As Integer
             ID = RowId
-            Dim email As New MailMessage(from, receipt)
+            Dim email As New MailMessage(from, toAddress)
             email.IsBodyHtml = False
             email.Body = Body
             email.Subject = "Find:" + RowId
@@ -404,7 +404,7 @@ Module MdlDataSendReceive
         Dim CurrentDT As String
         Dim ds As New DataSet
         Dim FileName As String
-        Dim CurrentLocationcode As Integer = GLOBAL_HashTable.Item(HTKey.MLDefaultLocation)
+        Dim CurrentLocationID As Integer = GLOBAL_HashTable.Item(HTKey.MLDefaultLocation)
         Dim OutBoxID As String
         Dim LocId As Integer
         Dim ToLocationID As Integer = Drow("LocationId")
@@ -423,7 +423,7 @@ Module MdlDataSendReceive
         Try
             OutBoxID = Drow("ID")
             LocId = Drow("LocationId")
-            FileName = "From_" & CurrentLocationcode & "_" & "To_" & ToLocationID.ToString + "_Id_" & OutBoxID & "_Time_" & CurrentDT + ".xml"
+            FileName = "From_" & CurrentLocationID & "_" & "To_" & ToLocationID.ToString + "_Id_" & OutBoxID & "_Time_" & CurrentDT + ".xml"
             Dim FolderRights As New System.Security.AccessControl.DirectorySecurity
             ' Add the FileSystemAccessRule to the security settings. 
             FolderRights.AddAccessRule((New System.Security.AccessControl.FileSystemAccessRule(New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.CreatorOwnerSid, Nothing), System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow)))
@@ -646,15 +646,15 @@ Module MdlDataSendReceive
     End Sub
     Public Sub ReceivedDataFromHOLocation()
         isMessageShow = False
-        Dim x As Integer = 0
-        Dim m As Double = 0
+        Dim ReceivedCount As Integer = 0
+        Dim LastOutBoxID As Double = 0
         Dim j As Integer = 1
         Dim bHasData As Boolean = False
         While True
             Try
-                Dim svc3 As New IxrinixService.Service1Client
+                Dim objService As New IxrinixService.Service1Client
                 Try
-                    svc3 = SetRemoteAccess()
+                    objService = SetRemoteAccess()
                     If Recdrequest Then
                         Try
                             Dim HOName As String
@@ -663,7 +663,7 @@ Module MdlDataSendReceive
                                 clientDeviceID = "NoNetwork"
                             End If
                             HOName = ReturnDataFromTable("LocationMaster", "LocationName", "LocationID", GLOBAL_HashTable(HTKey.MLDefaultLocation), True)
-                            svc3.AccessToHOData(" Recv request from " & HOName & "_" & System.Environment.MachineName & "_" & clientDeviceID, "", GLOBAL_HashTable(HTKey.MLDefaultLocation), False)
+                            objService.AccessToHOData(" Recv request from " & HOName & "_" & System.Environment.MachineName & "_" & clientDeviceID, "", GLOBAL_HashTable(HTKey.MLDefaultLocation), False)
                             iRecvCount = 0
                             Recdrequest = False
                         Catch ex As Exception
@@ -679,36 +679,36 @@ Module MdlDataSendReceive
                         Dim LocDs As New DataSet
                         Dim LocDataBin As Byte()
                         LocDataBin = Nothing
-                        LocDataBin = svc3.ReceiveDataFromRootLocation(LocData, GLOBAL_HashTable(HTKey.MLDefaultLocation), m, Val(GLOBAL_HashTable(HTKey.RecvBatchSize)))
+                        LocDataBin = objService.ReceiveDataFromRootLocation(LocData, GLOBAL_HashTable(HTKey.MLDefaultLocation), LastOutBoxID, Val(GLOBAL_HashTable(HTKey.RecvBatchSize)))
                         If Not LocDataBin Is Nothing Then
                             LocDs = DeCompressDataSet(LocDataBin)
                         End If
-                        If svc3.State <> CommunicationState.Closed Then
-                            svc3.Close()
+                        If objService.State <> CommunicationState.Closed Then
+                            objService.Close()
                         End If
                         If LocData = "" Then
                             If Not LocDs Is Nothing AndAlso Not LocDs.Tables.Count = 0 AndAlso Not LocDs.Tables(0).Rows.Count = 0 Then
                                 For i As Integer = 0 To LocDs.Tables(0).Rows.Count - 1
-                                    Dim LocReader As XElement
-                                    LocReader = XElement.Parse(LocDs.Tables(0).Rows(i).Item("OutboxXML"))
-                                    If LocReader Is Nothing Then
+                                    Dim LocElement As XElement
+                                    LocElement = XElement.Parse(LocDs.Tables(0).Rows(i).Item("OutboxXML"))
+                                    If LocElement Is Nothing Then
                                         Continue For
                                     End If
-                                    Dim LocLocationID As Double
-                                    LocLocationID = LocDs.Tables(0).Rows(i).Item("ID")
+                                    Dim OutBoxID As Double
+                                    OutBoxID = LocDs.Tables(0).Rows(i).Item("ID")
                                     isRes = LocDs.Tables(0).Rows(i).Item("isResponse")
                                     iRecvCount = 0
-                                    bHasData = clsDataAccess.SysncDataToLocal(LocReader, LocLocationID, isRes, True, IIf(j = 1 Or j = 100, True, False), LocDs.Tables(0).Rows(i).Item("Priority"))
-                                    m = LocLocationID
+                                    bHasData = clsDataAccess.SysncDataToLocal(LocElement, OutBoxID, isRes, True, IIf(j = 1 Or j = 100, True, False), LocDs.Tables(0).Rows(i).Item("Priority"))
+                                    LastOutBoxID = OutBoxID
                                     If bHasData Then
-                                        x = x + 1
+                                        ReceivedCount = ReceivedCount + 1
                                         j = j + 1
                                     End If
                                 Next
                                 Continue While
                             Else
-                                If m > 0 Then
-                                    m = 0
+                                If LastOutBoxID > 0 Then
+                                    LastOutBoxID = 0
                                     Continue While
                                 End If
                                 iRecvCount += 1
@@ -722,8 +722,8 @@ Module MdlDataSendReceive
                             logger.Log(My.Resources.BraviRia.ErrorReceiveData + "(Code 1): " + LocData, LogType.Sync)
                         End If
                     End If
-                    If x > 0 Then
-                        logger.Log(My.Resources.BraviRia.NumberofdatareceivedIP + ": " & x, LogType.Sync)
+                    If ReceivedCount > 0 Then
+                        logger.Log(My.Resources.BraviRia.NumberofdatareceivedIP + ": " & ReceivedCount, LogType.Sync)
                     End If
                     MemoryManagement.FlushMemory()
                     Exit While
@@ -731,7 +731,7 @@ Module MdlDataSendReceive
                 Catch ex As Exception
                     HashTableAddOrUpdate(HTKey.RecvBatchSize, 1)
                     logger.Log(My.Resources.BraviRia.ErrorReceiveData + "(Code 2): " + ex.Message, LogType.Sync)
-                    svc3.Abort()
+                    objService.Abort()
                     iRecvCount += 1
                     Exit While
                 End Try
@@ -753,28 +753,23 @@ Module MdlDataSendReceive
         Dim GCNTotalData As Integer
         Dim GTotalData As Double
         Dim loopchk As Boolean
-        Dim CurrentLocationcode As Integer = 0
-        Dim ConstLoc As Integer = 0
+        Dim CurrentLocationID As Integer = 0
+        Dim FailedLocationID As Integer = 0
         Dim ds As New DataSet
         Dim rs_temp1 As New DataSet
         Dim rs_temp2 As New DataSet
-        Const ML_IP As Integer = 52
-        Const ML_Export As Integer = 54
-        Const ML_FTP As Integer = 53
-        Const ML_Offline As Integer = 55
-        Const ML_SO As Integer = 747
-        Dim MethodOfLink As Integer
-        MethodOfLink = GLOBAL_HashTable(HTKey.MethodOfLink)
+        Dim iMethodOfLink As Integer
+        iMethodOfLink = GLOBAL_HashTable(HTKey.MethodOfLink)
         Dim StartPoint As Double = 0
-        Dim TotalCount As Double = 0
+        Dim MaxID As Double = 0
         Dim EndPoint As Double = 0
         GCNTotalData = 0
         GTotalData = 0
         j = 0
         loopchk = True
 
-        Select Case MethodOfLink
-            Case ML_IP, ML_SO
+        Select Case iMethodOfLink
+            Case MethodOfLink.IP, MethodOfLink.LinkWithoutIP
                 isMessageShow = False
                 If Sendrequest Then
                     Try
@@ -852,26 +847,26 @@ Module MdlDataSendReceive
                     logger.Log(My.Resources.BraviRia.TotalDataSend + " IP: " & cnt, LogType.Sync)
                 End If
 
-            Case 77
+            Case MethodOfLink.None
 
             Case Else
                 Try
                     Dim SendingMedium As String = ""
                     Dim TranferingLocationName As String
-                    If MethodOfLink = ML_Export Then
+                    If iMethodOfLink = MethodOfLink.EMAIL Then
                         SendingMedium = "EMAIL"
-                    ElseIf MethodOfLink = ML_FTP Then
+                    ElseIf iMethodOfLink = MethodOfLink.FTP Then
                         SendingMedium = "FTP"
-                    ElseIf MethodOfLink = ML_Offline Then
+                    ElseIf iMethodOfLink = MethodOfLink.Offline Then
                         SendingMedium = "OFFLINE"
                     End If
                     Dim strSql As String = "Select isnull(Min(ID),0) as MinID,isnull(Max(ID),0) as MaxID from OutBoxData where isUploaded = 0"
                     rs_temp1 = clsDataAccess.ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, strSql)
                     If rs_temp1.Tables(0).Rows.Count > 0 Then
                         StartPoint = rs_temp1.Tables(0).Rows(j).Item("MinID")
-                        TotalCount = rs_temp1.Tables(0).Rows(j).Item("MaxID")
-                        While StartPoint <= TotalCount
-                            clsUtility.AddInputParameter(list2, "MathodOfLink", MethodOfLink)
+                        MaxID = rs_temp1.Tables(0).Rows(j).Item("MaxID")
+                        While StartPoint <= MaxID
+                            clsUtility.AddInputParameter(list2, "MathodOfLink", iMethodOfLink)
                             clsUtility.AddInputParameter(list2, "StartPoint", StartPoint)
                             clsUtility.AddInputParameter(list2, "EndPoint", StartPoint + 99)
                             ds = clsDataAccess.ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, False, clsSQL.OutBoxData, list2)
@@ -883,24 +878,24 @@ Module MdlDataSendReceive
                                         clsDataAccess.ExecuteNonQuery(GLOBAL_HashTable(HTKey.ConnectionString).ToString, "Delete From OutBoxData where ID='" & ds.Tables(0).Rows(j).Item("ID") & "'")
                                         Continue For
                                     Else
-                                        If ConstLoc = ds.Tables(0).Rows(j).Item("locationID") Then
+                                        If FailedLocationID = ds.Tables(0).Rows(j).Item("locationID") Then
                                             Continue For
                                         Else
-                                            Select Case MethodOfLink
-                                                Case ML_Export 'Export Data by External Medium
+                                            Select Case iMethodOfLink
+                                                Case MethodOfLink.EMAIL 'Export Data by External Medium
                                                     If ExportFromDisc(ds.Tables(0).Rows(j)) Then
-                                                        ConstLoc = 0
+                                                        FailedLocationID = 0
                                                         GCNTotalData = GCNTotalData + 1
                                                     Else
-                                                        ConstLoc = ds.Tables(0).Rows(j).Item("locationID")
+                                                        FailedLocationID = ds.Tables(0).Rows(j).Item("locationID")
                                                     End If
 
-                                                Case ML_FTP, ML_Offline 'FTP 
+                                                Case MethodOfLink.FTP, MethodOfLink.Offline 'FTP 
                                                     If ExportFromDisc(ds.Tables(0).Rows(j)) Then
-                                                        ConstLoc = 0
+                                                        FailedLocationID = 0
                                                         GCNTotalData = GCNTotalData + 1
                                                     Else
-                                                        ConstLoc = ds.Tables(0).Rows(j).Item("locationID")
+                                                        FailedLocationID = ds.Tables(0).Rows(j).Item("locationID")
                                                     End If
 
                                             End Select
@@ -909,7 +904,7 @@ Module MdlDataSendReceive
                                     End If
                                 Next
                             End If
-                            ConstLoc = 0
+                            FailedLocationID = 0
                             StartPoint = StartPoint + 100
                             If j > 0 Then
                                 logger.Log(My.Resources.BraviRia.TotalDataSend + " " + SendingMedium + ": " & GCNTotalData, LogType.Sync)
@@ -925,17 +920,17 @@ Module MdlDataSendReceive
                     list2.Clear()
                 End Try
         End Select
-        If MethodOfLink = ML_Offline Then
+        If iMethodOfLink = MethodOfLink.Offline Then
             CreateZipFile()
-        ElseIf (MethodOfLink = ML_Export) Or (MethodOfLink = ML_FTP) Then
+        ElseIf (iMethodOfLink = MethodOfLink.EMAIL) Or (iMethodOfLink = MethodOfLink.FTP) Then
             CreateAttachment()
         End If
-        If MethodOfLink = ML_Export Then
+        If iMethodOfLink = MethodOfLink.EMAIL Then
             SendAttachedEmail()
-        ElseIf MethodOfLink = ML_FTP Then
+        ElseIf iMethodOfLink = MethodOfLink.FTP Then
             UploadFile()
         End If
-        If MethodOfLink <> ML_IP Then
+        If iMethodOfLink <> MethodOfLink.IP Then
             FrmTransfer.CheckmailAndProbAndFTP()
         End If
         TimerOnOff = False
@@ -946,7 +941,7 @@ Module MdlDataSendReceive
 
     End Sub
     Public Sub CreateZipFile()
-        Dim CurrentLocationcode As Integer = GLOBAL_HashTable(HTKey.MLDefaultLocation)
+        Dim CurrentLocationID As Integer = GLOBAL_HashTable(HTKey.MLDefaultLocation)
         Dim j As Integer
         Dim ExportDirInfo As New IO.DirectoryInfo(GLOBAL_HashTable(HTKey.ExportPath).ToString)
         Dim LocFiles As System.IO.FileInfo() = Nothing
@@ -987,7 +982,7 @@ Module MdlDataSendReceive
                             clientDeviceID = "NoNetwork"
                         End If
                         Dim LocId As String = ReturnDataFromTable("LocationMaster", "LocationId", "LocationName", DirInfo.Name, True)
-                        ZipFileName = "From_" & CurrentLocationcode & "_" & "To_" & LocId + "_Time_" & CurrentDT & "_" & Environment.MachineName & "_" & clientDeviceID.ToString & ".zip"
+                        ZipFileName = "From_" & CurrentLocationID & "_" & "To_" & LocId + "_Time_" & CurrentDT & "_" & Environment.MachineName & "_" & clientDeviceID.ToString & ".zip"
                         FrmTransfer.Zip1.ArchiveFile = GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name & "\" & ZipFileName
                         FrmTransfer.Zip1.Compress()
 
@@ -1016,7 +1011,7 @@ Module MdlDataSendReceive
         Next
     End Sub
     Public Sub CreateAttachment()
-        Dim CurrentLocationcode As Integer = GLOBAL_HashTable(HTKey.MLDefaultLocation)
+        Dim CurrentLocationID As Integer = GLOBAL_HashTable(HTKey.MLDefaultLocation)
         Dim j As Integer
         Dim ExportDirInfo As New IO.DirectoryInfo(GLOBAL_HashTable(HTKey.ExportPath).ToString)
         Dim LocFiles As System.IO.FileInfo() = Nothing
@@ -1077,7 +1072,7 @@ Module MdlDataSendReceive
                                 Dim LocId As String
                                 LocId = ReturnDataFromTable("LocationMaster", "LocationId", "LocationName", DirInfo.Name, True)
 
-                                ZipFileName = "From_" & CurrentLocationcode & "_" & "To_" & LocId + "_Time_" & CurrentDT & "_" & Environment.MachineName & "_" & netMac.ToString & ".zip"
+                                ZipFileName = "From_" & CurrentLocationID & "_" & "To_" & LocId + "_Time_" & CurrentDT & "_" & Environment.MachineName & "_" & netMac.ToString & ".zip"
                                 FrmTransfer.Zip1.ArchiveFile = GLOBAL_HashTable(HTKey.ExportPath).ToString & "\" & DirInfo.Name & "\" & ZipFileName
                                 FrmTransfer.Zip1.Compress()
                                 LocFiles = DirInfo.GetFiles("*.xml")
@@ -1146,7 +1141,7 @@ Module MdlDataSendReceive
         Dim HOName As String = ""
         Dim FileName As String = ""
         OutPutPath = GLOBAL_HashTable(HTKey.ExportPath)
-        Dim LocationcodeString As Integer = GLOBAL_HashTable(HTKey.MLDefaultLocation)
+        Dim CurrentLocationID As Integer = GLOBAL_HashTable(HTKey.MLDefaultLocation)
         Dim FTPHost As String = GLOBAL_HashTable(HTKey.FTPHost).ToString
         Dim FTPUser As String = GLOBAL_HashTable(HTKey.FTPUser).ToString
         Dim FTPPass As String = GLOBAL_HashTable(HTKey.FTPPass).ToString
@@ -1176,15 +1171,15 @@ Module MdlDataSendReceive
                         Dim objFTP As New Syverio.ftp.FTPclient("ftp://" & FTPHost & IIf(FTPPort = "21", "", ":" & FTPPort), FTPUser, FTPPass, FTPDirectory, IIf(FTPAuthentication = "False", False, True))
                         Try
                             objFTP.ListDirectory("")
-                        Catch exFHOS As Exception
-                            If exFHOS.Message.Contains("(503)") Then
-                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFHOS.Message, LogType.Sync)
-                            ElseIf exFHOS.Message.Contains("Invalid URI") Then
-                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFHOS.Message + ": " & objFTP.Hostname, LogType.Sync)
-                            ElseIf exFHOS.Message.Contains("Unable to connect") Then
-                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFHOS.Message + " - " + My.Resources.BraviRia.CheckNetworkConnection, LogType.Sync)
+                        Catch exFTP As Exception
+                            If exFTP.Message.Contains("(503)") Then
+                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFTP.Message, LogType.Sync)
+                            ElseIf exFTP.Message.Contains("Invalid URI") Then
+                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFTP.Message + ": " & objFTP.Hostname, LogType.Sync)
+                            ElseIf exFTP.Message.Contains("Unable to connect") Then
+                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFTP.Message + " - " + My.Resources.BraviRia.CheckNetworkConnection, LogType.Sync)
                             Else
-                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFHOS.Message, LogType.Sync)
+                                logger.Log(My.Resources.BraviRia.ErrorinConnectingFTPServer + ": " & exFTP.Message, LogType.Sync)
                             End If
                             UploadFile = False
                             Exit Function
@@ -1218,7 +1213,7 @@ Module MdlDataSendReceive
         End Try
     End Function
     Public Sub DownLoadFile()
-        Dim LocationcodeString As String = GLOBAL_HashTable(HTKey.MLDefaultLocation)
+        Dim CurrentLocationID As String = GLOBAL_HashTable(HTKey.MLDefaultLocation)
         Dim LocationNameString As String = GLOBAL_HashTable(HTKey.MLCurrentLocationName)
         Dim j As Integer = 1
         Dim FTPHost As String = GLOBAL_HashTable(HTKey.FTPHost).ToString
@@ -1239,11 +1234,11 @@ Module MdlDataSendReceive
             Dim objFTP As New Syverio.ftp.FTPclient("ftp://" & FTPHost & IIf(FTPPort = "21", "", ":" & FTPPort), FTPUser, FTPPass, FTPDirectory, IIf(FTPAuthentication = "False", False, True))
 
             DirInfo = objFTP.ListDirectoryDetail(FTPDirectory & "/FR6ExportImport/" & LocationNameString & "/")
-            Dim test As List(Of Syverio.ftp.FTPfileInfo) = DirInfo.GetFiles("")
+            Dim RemoteFiles As List(Of Syverio.ftp.FTPfileInfo) = DirInfo.GetFiles("")
             If Not My.Computer.FileSystem.DirectoryExists(GLOBAL_HashTable(HTKey.ImportPath)) Then ' check the name of your directory
                 My.Computer.FileSystem.CreateDirectory(GLOBAL_HashTable(HTKey.ImportPath)) ' here you create your directory
             End If
-            For Each FtpFile In test
+            For Each FtpFile In RemoteFiles
                 If FtpFile.FullName = "" Then
                 Else
                     If objFTP.FtpFileExists(FtpFile.FullName) Then
@@ -1327,7 +1322,7 @@ Module MdlDataSendReceive
 #Region "Start Dependency"
     <System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Performance", "CA1806:DoNotIgnoreMethodResults")>
     Public Sub StartAPIURL(Optional bDeleteProcess As Boolean = False)
-        Dim SyveRioAPIprocss As System.Diagnostics.Process
+        Dim SyverioAPIProcess As System.Diagnostics.Process
         Dim strarg As String = ""
         If fsoFile.FileExists("API\SyverioAPI.exe") = False Then
             Return
@@ -1337,8 +1332,8 @@ Module MdlDataSendReceive
                 Dim processes As System.Diagnostics.Process()
                 processes = System.Diagnostics.Process.GetProcessesByName("SyverioAPI")
                 If processes.Length > 0 Then
-                    For Each processes_Item As System.Diagnostics.Process In processes
-                        processes_Item.Kill()
+                    For Each runningProcess As System.Diagnostics.Process In processes
+                        runningProcess.Kill()
                     Next
                 End If
             Catch ex As Exception
@@ -1354,7 +1349,7 @@ Module MdlDataSendReceive
 
         startInfo.CreateNoWindow = True
         startInfo.WindowStyle = ProcessWindowStyle.Hidden
-        SyveRioAPIprocss = Process.Start(startInfo)
+        SyverioAPIProcess = Process.Start(startInfo)
         If bDeleteProcess Then
             logger.Log("API URL started.", LogType.Sync)
         End If
@@ -1373,8 +1368,8 @@ Module MdlDataSendReceive
                         Dim processes As System.Diagnostics.Process()
                         processes = System.Diagnostics.Process.GetProcessesByName("SyverioLWOIP")
                         If processes.Length > 0 Then
-                            For Each processes_Item As System.Diagnostics.Process In processes
-                                processes_Item.Kill()
+                            For Each runningProcess As System.Diagnostics.Process In processes
+                                runningProcess.Kill()
                             Next
                         End If
                     Catch ex As Exception
