@@ -187,7 +187,7 @@ Public Class clsDataAccess
         Dim cnTemp As Database = CreateConnection(sConnString)
         Dim cmd As System.Data.Common.DbCommand = cnTemp.GetSqlStringCommand(sCommandText)
         cmd.CommandTimeout = 10 * 60
-        ExecuteReader = CType(cnTemp.ExecuteReader(cmd), SqlClient.SqlDataReader)
+        ExecuteReader = cnTemp.ExecuteReader(cmd)
         cmd = Nothing
         cnTemp = Nothing
     End Function
@@ -383,16 +383,16 @@ Public Class clsDataAccess
             Throw New ArgumentException("Stored procedure name cannot be null or empty string.")
         End If
         Dim cnTemp As Database = CreateConnection(sConnString)
-        Dim return1 As Object = Nothing
+        Dim outputValue As Object = Nothing
         Using cmd As System.Data.Common.DbCommand = cnTemp.GetStoredProcCommand(spName)
             cmd.CommandTimeout = 10 * 60 ' 10 Mins
             For Each param As SqlParameter In sqlParams
                 cmd.Parameters.Add(param)
             Next
-            return1 = cnTemp.ExecuteScalar(cmd)
+            outputValue = cnTemp.ExecuteScalar(cmd)
 
             ' The scalar result above is replaced by the output parameter read after execution.
-            return1 = cmd.Parameters(strOutput).Value
+            outputValue = cmd.Parameters(strOutput).Value
             sqlParams.Clear()
 
             For Each param As SqlParameter In cmd.Parameters
@@ -401,7 +401,7 @@ Public Class clsDataAccess
         End Using
 
         cnTemp = Nothing
-        Return return1
+        Return outputValue
     End Function
 
     Public Shared Function ExecuteScalar(ByVal cnTemp As Database, ByVal isStoredProc As Boolean, ByVal sCommandText As String, ByVal sqlParams As IList(Of System.Data.SqlClient.SqlParameter)) As Object
@@ -765,8 +765,8 @@ Public Class clsDataAccess
     ''' was applied. isResponse counts earlier failed attempts on this row.
     ''' </summary>
     Public Shared Function SysncDataToLocal(ByVal xElement As XElement, ByVal OutBoxID As Double, ByVal isResponse As Integer, ByRef RDSError As Boolean, ByVal bUpdateLocation As Boolean, ByVal iPriority As Integer) As Boolean
-        Dim ic As Integer = 0
-' ic is declared above Start so a restart keeps its value.
+        Dim fetchCount As Integer = 0
+' fetchCount is declared above Start so a restart keeps its value.
 Start:
         RDSError = False
         Dim message As String = ""
@@ -828,18 +828,18 @@ Start:
             End If
             ' Only on a repeat attempt (isResponse above 0), and only once per pass, is a foreign
             ' key failure answered by fetching the referenced rows from head office. A successful
-            ' fetch resets ic and restarts the whole import, so each successful fetch allows
+            ' fetch resets fetchCount and restarts the whole import, so each successful fetch allows
             ' another pass.
             If isResponse > 0 Then
-                If ic = 0 Then
+                If fetchCount = 0 Then
                     If message.Contains("FOREIGN KEY") Then
                         If GetforeignDetail(message.ToString, xElement, RDSError) Then
-                            ic = 0
+                            fetchCount = 0
                             GoTo Start
                         End If
                         ' When the fetch fails, LASTIF sees False. The row is neither deleted nor
                         ' updated and the function returns False.
-                        ic = 1
+                        fetchCount = 1
                         GoTo LASTIF
                     End If
                 End If
@@ -942,7 +942,7 @@ LASTIF:
             ForeignKey = Mid(strError, iFirstLocation, iSecondLocation - iFirstLocation)
             ' Only the first column of the key (rkey1 and fkey1) and the first returned row are
             ' used, so a composite key is matched on its first column alone.
-            Dim constr As String = "select cast(f.name  as varchar(255)) as foreign_key_name, cast(c.name as  varchar(255)) as foreign_table , cast(fc.name as varchar(255)) as foreign_column,cast(p.name as varchar(255)) as primary_table , cast(rc.name as varchar(255)) as primary_column " &
+            Dim fkQuery As String = "select cast(f.name  as varchar(255)) as foreign_key_name, cast(c.name as  varchar(255)) as foreign_table , cast(fc.name as varchar(255)) as foreign_column,cast(p.name as varchar(255)) as primary_table , cast(rc.name as varchar(255)) as primary_column " &
                                     "from sysobjects f" &
                                     " inner join sysobjects c on  f.parent_obj = c.id" &
                                     " inner join sysreferences r on f.id =  r.constid" &
@@ -957,7 +957,7 @@ LASTIF:
             fkParams.Add(New SqlParameter("@ForeignKey", ForeignKey))
             Dim ds As New DataSet
             Dim ds2 As New DataSet
-            ds = ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, False, constr, fkParams)
+            ds = ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, False, fkQuery, fkParams)
             If ds.Tables(0).Rows.Count > 0 Then
                 Dim strForeignTable As String = ""
                 Dim strForeignColumn As String = ""
@@ -972,7 +972,7 @@ LASTIF:
 
 
                 Dim foreignxml As XElement = Nothing
-                Dim strconn As String = ""
+                Dim strValuesQuery As String = ""
                 Dim valueParams As New List(Of SqlParameter)
 
                 ' Collects the foreign column's value from every row of the foreign table in the
@@ -982,14 +982,14 @@ LASTIF:
                 For Each mainElement As XElement In ErrorElement.Elements
                     If mainElement.HasAttributes Then
                         If mainElement.Attribute("Table").Value.ToLower = strForeignTable.ToLower Then
-                            For Each sublementchild As XElement In mainElement.Elements
-                                If sublementchild.Name.ToString.ToLower = strForeignColumn.ToLower Then
+                            For Each columnElement As XElement In mainElement.Elements
+                                If columnElement.Name.ToString.ToLower = strForeignColumn.ToLower Then
                                     Dim paramName As String = "@Value" & valueParams.Count
                                     ' Two rows with values 5 and 7 give "Select @Value0 as
                                     ' [CustomerID] UNION Select @Value1 as [CustomerID]". UNION
                                     ' also drops repeated values.
-                                    strconn = strconn & IIf(strconn.Length > 0, " UNION ", "") & "Select " & paramName & " as " & QuoteIdentifier(strForeignColumn)
-                                    valueParams.Add(New SqlParameter(paramName, sublementchild.Value))
+                                    strValuesQuery = strValuesQuery & IIf(strValuesQuery.Length > 0, " UNION ", "") & "Select " & paramName & " as " & QuoteIdentifier(strForeignColumn)
+                                    valueParams.Add(New SqlParameter(paramName, columnElement.Value))
                                 End If
                             Next
                         End If
@@ -1002,7 +1002,7 @@ LASTIF:
                 ' Keeps only values with no matching row in the local primary table. At least one
                 ' value must have been collected; with none, the derived table is empty text, the
                 ' query throws, and the Catch returns False.
-                query = "Select X." & QuoteIdentifier(strForeignColumn) & " FROM (" & strconn & ") as X LEFT JOIN " & QuoteIdentifier(strPrimaryTable) & " AS P ON P." & QuoteIdentifier(strPrimaryColumn) & " = X." & QuoteIdentifier(strForeignColumn) & " WHERE P." & QuoteIdentifier(strPrimaryColumn) & " IS NULL"
+                query = "Select X." & QuoteIdentifier(strForeignColumn) & " FROM (" & strValuesQuery & ") as X LEFT JOIN " & QuoteIdentifier(strPrimaryTable) & " AS P ON P." & QuoteIdentifier(strPrimaryColumn) & " = X." & QuoteIdentifier(strForeignColumn) & " WHERE P." & QuoteIdentifier(strPrimaryColumn) & " IS NULL"
                 ds2 = ExecuteDataSet(GLOBAL_HashTable(HTKey.ConnectionString).ToString, False, query, valueParams)
                 If ds2.Tables(0).Rows.Count > 0 Then
                     Dim strValue As String = ""
@@ -1079,8 +1079,8 @@ LASTIF:
     ''' row is then left in place.
     ''' </summary>
     Public Shared Function SaveDataToRemoteLocation(ByVal strXML As String, ByVal iLocationID As Integer, ByVal OutBoxID As Double, ByVal isResponse As Integer, ByRef RDSError As Boolean, ByVal bUpdateLocation As Boolean, Optional iPriority As Integer = 0) As Boolean
-        Dim ic = 0
-' ic is declared above Start so the single GUID refresh survives the restart. Each restart parses
+        Dim userUpdateCount = 0
+' userUpdateCount is declared above Start so the single GUID refresh survives the restart. Each restart parses
 ' strXML again.
 Start:
         Dim message As String = ""
@@ -1148,10 +1148,10 @@ Start:
                 Else
                     ' A GUID mismatch on the first pass refreshes the user hash from head office
                     ' and restarts. A second mismatch falls through and the row is deleted.
-                    If ic = 0 Then
+                    If userUpdateCount = 0 Then
                         If message.Contains("GUID mismatch: Unauthorized access as the data is from unknown source") Then
                             UpdateUser("")
-                            ic = 1
+                            userUpdateCount = 1
                             GoTo Start
                         End If
                     End If
@@ -1259,9 +1259,9 @@ LAST:
         SaveData = False
         Dim intDeadlockCounter As Integer = 0
         Dim ifileGroupCounter As Integer = 0
-        Dim autoSerial As Integer
+        Dim userUpdateCount As Integer
         Dim bckoutput1 As String = output1.ToString
-        autoSerial = 0
+        userUpdateCount = 0
         ' The payload text is captured before Start because compression below sets the caller's
         ' xElement to Nothing. Each retry compresses again from this string. Both xElement and
         ' output1 are read outside the Try, so neither may be Nothing.
@@ -1321,9 +1321,9 @@ Start:
 
                         logger.Log(Message, LogType.Sync)
 
-                    ElseIf autoSerial = 0 AndAlso Message.Contains("GUID mismatch: Unauthorized access as the data is from unknown source") Then
+                    ElseIf userUpdateCount = 0 AndAlso Message.Contains("GUID mismatch: Unauthorized access as the data is from unknown source") Then
                         UpdateUser("")
-                        autoSerial = 1
+                        userUpdateCount = 1
                         GoTo Start
                     ElseIf Message.Contains("Violation of PRIMARY KEY") Or
                             Message.Contains("Violation of UNIQUE KEY constraint") Or
