@@ -85,7 +85,6 @@ Public Class clsXmlUtility
     End Function
     Private Shared Sub AddParValue(ByRef xElement As XElement, ByVal sqlCommand As SqlCommand, ByVal sqlConnection As SqlConnection, ByVal strTableName As String, ByVal mytransaction As SqlTransaction, ByVal hashTable As Hashtable)
         sqlCommand.Parameters.Clear()
-        Dim temp As String = String.Empty
         Dim i As Integer
         For Each xele As XElement In xElement.Elements
             If xele.Attributes("FKey").Any() Then
@@ -124,7 +123,6 @@ Public Class clsXmlUtility
 
     Private Shared Sub AddParValue(ByRef xElement As XElement, ByVal sqlCommand As SqlCommand, ByVal hashTable As Hashtable, Optional ByVal sIDColumnName As String = "")
         sqlCommand.Parameters.Clear()
-        Dim temp As String = String.Empty
 
         For Each xele As XElement In xElement.Elements
             If xele.Name.LocalName <> sIDColumnName Then
@@ -147,7 +145,6 @@ Public Class clsXmlUtility
 
     Private Shared Sub AddParValue(ByVal xElement As XElement, ByVal sqlCommand As SqlCommand)
         sqlCommand.Parameters.Clear()
-        Dim temp As String = String.Empty
         For Each xele As XElement In xElement.Elements
             If xele.Name.LocalName.ToLower() <> "where" Then
                 sqlCommand.Parameters.AddWithValue("@" + xele.Name.LocalName, xele.Value)
@@ -185,7 +182,7 @@ Public Class clsXmlUtility
         SqlCommand.Transaction = myTransaction
         dr = SqlCommand.ExecuteReader
         While (dr.Read())
-            For i As Integer = CInt(0) To dr.FieldCount - 1
+            For i As Integer = 0 To dr.FieldCount - 1
                 ' Add the column name to array
                 ReDim Preserve arrColumnList(UBound(arrColumnList) + 1)
                 arrColumnList(UBound(arrColumnList) - 1) = dr.GetValue(i)
@@ -202,7 +199,7 @@ Public Class clsXmlUtility
         SqlCommand.Transaction = myTransaction
         dr = SqlCommand.ExecuteReader
         While (dr.Read())
-            For i As Integer = CInt(0) To dr.FieldCount - 1
+            For i As Integer = 0 To dr.FieldCount - 1
                 '  xml must contain the genid else add to xml data for all insert or update if genid is there
                 If xElement.Attributes("GenID8Remote").Any() AndAlso xElement.Attribute("IDColumnName").Value = dr.GetName(i) Then
                     ' do nothing 
@@ -279,7 +276,6 @@ Public Class clsXmlUtility
         Dim blnSuccess As Boolean = False
         Dim cmd As SqlCommand = Nothing
         Dim headerString As New StringBuilder
-        Dim temp As String = ""
 
 
         SQLConnection = New SqlConnection(GLOBAL_HashTable(HTKey.ConnectionString).ToString)
@@ -320,9 +316,8 @@ Public Class clsXmlUtility
             AddXmlForUpdate(xRoot, "OutBoxData", listColumnNameValue, strWhereCond, "")
             listColumnNameValue.Clear()
 
-            temp = CStr(iCurrentLocationID)
             Dim iSerialNo As Double
-            iSerialNo = GenerateSerialNumber(SQLConnection, "OutboxData", "ID", CInt(temp), sqlTrans)
+            iSerialNo = GenerateSerialNumber(SQLConnection, "OutboxData", "ID", iCurrentLocationID, sqlTrans)
 
             headerString = New StringBuilder()
             headerString.Append("insert into OutBoxData(ID, OutBoxXML, LocationID,IsResponse) values(@ID, @OutboxXML,@LocationId, @IsResponse)")
@@ -560,8 +555,8 @@ Public Class clsXmlUtility
         Dim arrLocationOnly(1) As String
         Dim i As Integer
         Dim sql As SqlCommand = Nothing
-        Dim intOldHash As Integer = 0
-        Dim intParentHash As Integer = 0
+        Dim intLocationID As Integer = 0
+        Dim intParentLocationID As Integer = 0
         Dim strServer As String = ""
         Dim flgSync As Boolean
         Dim flgRedirected As Boolean = False
@@ -570,11 +565,11 @@ Public Class clsXmlUtility
         Dim dr As SqlDataReader
         Dim sqlBuilder As StringBuilder
 
-        ' Use LINQ select to get the strServerToServerProductMasterSearch
+        ' Use LINQ select to split the rows of productchildmaster from those of the other tables
         Dim ListOfTables As IEnumerable(Of XElement) = XElement.Parse(strXMLData).Elements().Where(Function(x) x.Attribute("Table") IsNot Nothing)
-        Dim strServerToServerProductMasterSearch As XElement = New XElement("Sql", ListOfTables.Where(Function(x) x.Attribute("Table").Value = "productchildmaster"))
+        Dim xElementProductChild As XElement = New XElement("Sql", ListOfTables.Where(Function(x) x.Attribute("Table").Value = "productchildmaster"))
 
-        Dim strServerToClientContactLeadMasterSearch As XElement = New XElement("Sql", ListOfTables.Where(Function(x) x.Attribute("Table").Value <> "productchildmaster"))
+        Dim xElementOtherTables As XElement = New XElement("Sql", ListOfTables.Where(Function(x) x.Attribute("Table").Value <> "productchildmaster"))
 
         If String.IsNullOrEmpty(sExportTableName) = False Then
 
@@ -605,20 +600,20 @@ Public Class clsXmlUtility
             dr = sql.ExecuteReader
             While (dr.Read)
                 flgRedirected = False
-                If intOldHash <> dr.GetValue(0) Then
-                    intOldHash = dr.GetValue(0)
+                If intLocationID <> dr.GetValue(0) Then
+                    intLocationID = dr.GetValue(0)
                     flgSync = dr.GetValue(1)
-                    intParentHash = dr.GetValue(2)
+                    intParentLocationID = dr.GetValue(2)
 
                     Select Case iMLDataType
                         Case ML_DataType.PrimaryMain To ML_DataType.AcSub
 
                             If flgSync = True Then
-                                If intParentHash = iCreateLocationID Or intParentHash = iModifyLocationID Then   ' If Export Location is one of the Import Location then
+                                If intParentLocationID = iCreateLocationID Or intParentLocationID = iModifyLocationID Then   ' If Export Location is one of the Import Location then
                                     flgRedirected = True
                                 End If
                             Else
-                                If intOldHash = iForOrToLocationID Or intOldHash = iFromLocationID Then   ' If Export Location is one of the Import Location then
+                                If intLocationID = iForOrToLocationID Or intLocationID = iFromLocationID Then   ' If Export Location is one of the Import Location then
                                     flgRedirected = True
                                 End If
 
@@ -630,7 +625,7 @@ Public Class clsXmlUtility
                             flgRedirected = True
                     End Select
                     If flgRedirected = True Then
-                        arrLocationOnly(UBound(arrLocationOnly) - 1) = intOldHash
+                        arrLocationOnly(UBound(arrLocationOnly) - 1) = intLocationID
                         ReDim Preserve arrLocationOnly(UBound(arrLocationOnly) + 1)
                     End If
 
@@ -638,7 +633,7 @@ Public Class clsXmlUtility
             End While
 
             dr.Close()
-            If strServerToServerProductMasterSearch.HasElements = True Then
+            If xElementProductChild.HasElements = True Then
                 sqlBuilder = New StringBuilder
 
                 ' Below Sql Stmt will fetch List of Servers for sending export data 
@@ -651,13 +646,13 @@ Public Class clsXmlUtility
                 dr = sql.ExecuteReader
                 While (dr.Read)
                     flgRedirected = False
-                    If intOldHash <> dr.GetValue(0) Then
-                        intOldHash = dr.GetValue(0)
+                    If intLocationID <> dr.GetValue(0) Then
+                        intLocationID = dr.GetValue(0)
                         flgSync = dr.GetValue(1)
-                        intParentHash = dr.GetValue(2)
+                        intParentLocationID = dr.GetValue(2)
 
 
-                        arrLocationServer(UBound(arrLocationServer) - 1) = intOldHash
+                        arrLocationServer(UBound(arrLocationServer) - 1) = intLocationID
                         ReDim Preserve arrLocationServer(UBound(arrLocationServer) + 1)
 
 
@@ -669,11 +664,11 @@ Public Class clsXmlUtility
                     If arrLocationServer(i) = "" Then
                         Continue For
                     End If
-                    dblSerialNumber = GenerateSerialNumber(sqlConnection, "OutboxData", "ID", intParentHash, myTransaction)
+                    dblSerialNumber = GenerateSerialNumber(sqlConnection, "OutboxData", "ID", intParentLocationID, myTransaction)
 
                     sql = New SqlCommand("insert into " & sExportTableName & " (ID, " & sExportTableColumnName & ", LocationID) values(@ID, @sXml, @LocationID)", sqlConnection)
                     sql.Parameters.AddWithValue("@ID", dblSerialNumber)
-                    sql.Parameters.AddWithValue("@sXml", strServerToServerProductMasterSearch.ToString)
+                    sql.Parameters.AddWithValue("@sXml", xElementProductChild.ToString)
                     sql.Parameters.AddWithValue("@LocationID", arrLocationServer(i))
 
                     sql.Transaction = myTransaction
@@ -688,11 +683,11 @@ Public Class clsXmlUtility
                 If arrLocationOnly(i) = "" Then
                     Continue For
                 End If
-                dblSerialNumber = GenerateSerialNumber(sqlConnection, "OutboxData", "ID", intParentHash, myTransaction)
+                dblSerialNumber = GenerateSerialNumber(sqlConnection, "OutboxData", "ID", intParentLocationID, myTransaction)
 
                 sql = New SqlCommand("insert into " & sExportTableName & " (ID, " & sExportTableColumnName & ", LocationID) values(@ID, @sXml, @LocationID)", sqlConnection)
                 sql.Parameters.AddWithValue("@ID", dblSerialNumber)
-                sql.Parameters.AddWithValue("@sXml", strServerToClientContactLeadMasterSearch.ToString)
+                sql.Parameters.AddWithValue("@sXml", xElementOtherTables.ToString)
                 sql.Parameters.AddWithValue("@LocationID", arrLocationOnly(i))
 
                 sql.Transaction = myTransaction
@@ -999,7 +994,7 @@ Public Class clsXmlUtility
 
     Public Shared Function GenerateChildID(ByVal SQLConnection As SqlConnection, ByVal strTableName As String, ByVal strColumnName As String, ByVal strWhere As String, ByVal iNoOfChar As NoOfChar, ByVal iBase As Base, ByVal strProductId As String, ByVal strLocationCode As String, ByVal mytransaction As SqlTransaction) As String
         Dim sqlCommand As SqlCommand = Nothing
-        Dim iLastNumber As String = ""
+        Dim strLastNumber As String = ""
         Dim strSql As New StringBuilder
 
         ' Get last number
@@ -1008,9 +1003,9 @@ Public Class clsXmlUtility
         strSql.Append("SELECT ChildID FROM ProductChildMaster WHERE  " & strWhere)
         sqlCommand = New SqlCommand(strSql.ToString, SQLConnection)
         sqlCommand.Transaction = mytransaction
-        iLastNumber = sqlCommand.ExecuteScalar
+        strLastNumber = sqlCommand.ExecuteScalar
 
-        If iLastNumber = "" Then
+        If strLastNumber = "" Then
             strSql = New StringBuilder
             strSql.Append("SELECT ISNULL(MAX(ChildID), '') FROM ProductChildMaster WHERE ProductID = @ProductID AND LocationCode = @LocationCode")
             sqlCommand = New SqlCommand(strSql.ToString, SQLConnection)
@@ -1018,38 +1013,38 @@ Public Class clsXmlUtility
             sqlCommand.Parameters.AddWithValue("@LocationCode", If(strLocationCode, ""))
             sqlCommand.Transaction = mytransaction
 
-            iLastNumber = sqlCommand.ExecuteScalar
-            If iLastNumber = "" Then
+            strLastNumber = sqlCommand.ExecuteScalar
+            If strLastNumber = "" Then
                 Select Case iNoOfChar
                     Case NoOfChar.OneDigit
-                        iLastNumber = "0"
+                        strLastNumber = "0"
                     Case NoOfChar.TwoDigit
-                        iLastNumber = "00"
+                        strLastNumber = "00"
                     Case NoOfChar.ThreeDigit
-                        iLastNumber = "000"
+                        strLastNumber = "000"
                     Case NoOfChar.FourDigit
-                        iLastNumber = "0000"
+                        strLastNumber = "0000"
                     Case NoOfChar.FiveDigit
-                        iLastNumber = "00000"
+                        strLastNumber = "00000"
                     Case NoOfChar.SixDigit
-                        iLastNumber = "000000"
+                        strLastNumber = "000000"
                     Case NoOfChar.SevenDigit
-                        iLastNumber = "0000000"
+                        strLastNumber = "0000000"
                     Case NoOfChar.EightDigit
-                        iLastNumber = "00000000"
+                        strLastNumber = "00000000"
                     Case NoOfChar.NineDigit
-                        iLastNumber = "000000000"
+                        strLastNumber = "000000000"
                     Case NoOfChar.TenDigit
-                        iLastNumber = "0000000000"
+                        strLastNumber = "0000000000"
                 End Select
             End If
 
 
-            GenerateChildID = ReturnNewNumber(iLastNumber, iBase)
+            GenerateChildID = ReturnNewNumber(strLastNumber, iBase)
 
         Else
 
-            GenerateChildID = iLastNumber & "Old"
+            GenerateChildID = strLastNumber & "Old"
         End If
 
 
@@ -1057,7 +1052,7 @@ Public Class clsXmlUtility
 
     Public Shared Function GenerateCharID(ByVal SQLConnection As SqlConnection, ByVal strTable As String, ByVal strField As String, ByVal iNoOfChar As NoOfChar, ByVal iBase As Base, ByVal mytransaction As SqlTransaction) As String
         Dim sqlCommand As SqlCommand = Nothing
-        Dim iLastNumber As String = ""
+        Dim strLastNumber As String = ""
 
         Dim strSql As New StringBuilder
 
@@ -1065,34 +1060,34 @@ Public Class clsXmlUtility
         strSql.Append("SELECT ISNULL(MAX(" & strField & "), '') AS LastNumber FROM " & strTable)
         sqlCommand = New SqlCommand(strSql.ToString, SQLConnection)
         sqlCommand.Transaction = mytransaction
-        iLastNumber = sqlCommand.ExecuteScalar
+        strLastNumber = sqlCommand.ExecuteScalar
 
-        If iLastNumber = "" Then
+        If strLastNumber = "" Then
             Select Case iNoOfChar
                 Case NoOfChar.OneDigit
-                    iLastNumber = "0"
+                    strLastNumber = "0"
                 Case NoOfChar.TwoDigit
-                    iLastNumber = "00"
+                    strLastNumber = "00"
                 Case NoOfChar.ThreeDigit
-                    iLastNumber = "000"
+                    strLastNumber = "000"
                 Case NoOfChar.FourDigit
-                    iLastNumber = "0000"
+                    strLastNumber = "0000"
                 Case NoOfChar.FiveDigit
-                    iLastNumber = "00000"
+                    strLastNumber = "00000"
                 Case NoOfChar.SixDigit
-                    iLastNumber = "000000"
+                    strLastNumber = "000000"
                 Case NoOfChar.SevenDigit
-                    iLastNumber = "0000000"
+                    strLastNumber = "0000000"
                 Case NoOfChar.EightDigit
-                    iLastNumber = "00000000"
+                    strLastNumber = "00000000"
                 Case NoOfChar.NineDigit
-                    iLastNumber = "000000000"
+                    strLastNumber = "000000000"
                 Case NoOfChar.TenDigit
-                    iLastNumber = "0000000000"
+                    strLastNumber = "0000000000"
             End Select
         End If
 
-        GenerateCharID = ReturnNewNumber(iLastNumber, iBase)
+        GenerateCharID = ReturnNewNumber(strLastNumber, iBase)
 
 
     End Function
