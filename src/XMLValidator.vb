@@ -1,6 +1,5 @@
 Public Class XMLValidator
     Public Function ValidateXML(ByVal xElement As XElement, Optional ByVal iXMLDataType As MLExportImportDataType = -1) As Boolean
-        Dim bHasFalse As Boolean = False
         Dim bDelete As Boolean = False
         Dim xElementTrans As IEnumerable(Of XElement)
         ' Delete mode applies only when a Delete element is present without an Update element. It
@@ -97,8 +96,7 @@ Public Class XMLValidator
         End Select
         ' This always returns True when it is reached. A failed check is reported only by the
         ' exceptions thrown above.
-        bHasFalse = True
-        Return bHasFalse
+        Return True
     End Function
     Private Sub ChkTableExist(ByVal xElement As IEnumerable(Of XElement), ByVal strTableName As String, ByVal iMinCount As Int32, Optional ByVal strDisplayString As String = "")
         ' The count covers every element of the table, so duplicates count toward iMinCount. A
@@ -117,15 +115,15 @@ Public Class XMLValidator
     ''' This overload reports presence as a Boolean instead of throwing.
     ''' </summary>
     Private Function ChkTableExist(ByVal xElement As IEnumerable(Of XElement), ByVal strTableName As String) As Boolean
-        Dim TableAccount As IEnumerable(Of XElement) = From x As XElement In xElement Where x.Attribute("Table").Value = strTableName.ToLower
-        If TableAccount.Count = 0 Then
+        Dim TableElements As IEnumerable(Of XElement) = From x As XElement In xElement Where x.Attribute("Table").Value = strTableName.ToLower
+        If TableElements.Count = 0 Then
             Return False
         End If
         Return True
     End Function
     Private Sub ChkFieldExist(ByVal xElement As IEnumerable(Of XElement), ByVal strfieldName As String, ByVal strDisplayString As String)
-        Dim xlable As IEnumerable(Of XElement) = xElement.Elements(strfieldName.ToLower)
-        If Not xlable.Any Then
+        Dim xFields As IEnumerable(Of XElement) = xElement.Elements(strfieldName.ToLower)
+        If Not xFields.Any Then
             Throw New Exception("There is no " & strDisplayString & " in the XML")
         End If
     End Sub
@@ -141,9 +139,8 @@ Public Class XMLValidator
         End If
     End Sub
     Private Function ReturnField(ByVal xElement As IEnumerable(Of XElement), ByVal strTable As String, ByVal strField As String) As Decimal
-        Dim xElementSales As IEnumerable(Of XElement) = From x As XElement In xElement Where x.Attribute("Table").Value = strTable.ToLower
-        Dim vRet As Decimal = (From x As XElement In xElementSales.Elements(strField.ToLower) Select Decimal.Parse(x.Value)).Sum()
-        Return vRet
+        Dim xElementTable As IEnumerable(Of XElement) = From x As XElement In xElement Where x.Attribute("Table").Value = strTable.ToLower
+        Return (From x As XElement In xElementTable.Elements(strField.ToLower) Select Decimal.Parse(x.Value)).Sum()
     End Function
 
     Private Sub ChkAccountTransaction(ByVal xElement As IEnumerable(Of XElement), ByVal iXMLDataType As MLExportImportDataType, ByVal bDeleteXML As Boolean)

@@ -1271,7 +1271,7 @@ Public Module mdlStandard
 
     Public Function CheckFileAttribute(ByVal filename As String, ByVal attribute As System.IO.FileAttributes, Optional ByVal bIsFile As Boolean = True) As Boolean
 
-        If CType(System.IO.File.GetAttributes(filename), IO.FileAttributes) And attribute Then
+        If System.IO.File.GetAttributes(filename) And attribute Then
             Return True
         Else
             Return False
@@ -1317,8 +1317,8 @@ Public Module mdlStandard
 
 #Region "FUNCTION SPECIFIC SECTION"
 
-    Private Function SetFormatOfControlExtracted(ByVal strString As String, ByVal iCtx As Integer) As Integer
-        Return Len(strString) - iCtx
+    Private Function LengthAfterPosition(ByVal strString As String, ByVal iPosition As Integer) As Integer
+        Return Len(strString) - iPosition
     End Function
 
     Public Function SetFormatOfControl(ByVal iKey As Integer, ByVal DataType As iDataType, Optional ByVal strString As String = "", Optional ByVal flgShift As Boolean = False) As Boolean
@@ -1338,7 +1338,7 @@ Public Module mdlStandard
                 'error
 
                 'see if key is alphabets or a number
-                If iKey >= Keys.A And iKey <= Keys.Z Or iKey = GLOBAL_iFusionMarketing Then 'RestaurantMod-V14.0 'Changed Value '&
+                If iKey >= Keys.A And iKey <= Keys.Z Or iKey = Keys.Space Then 'RestaurantMod-V14.0 'Changed Value '&
                     'ok, key is allowed
                     Return False
                 Else
@@ -1375,7 +1375,7 @@ Public Module mdlStandard
                         Return True
                     End If
                 Else
-                    If iKey >= Keys.A And iKey <= Keys.Z Or (iKey >= Keys.D0 And iKey <= Keys.D9) Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Decimal Or iKey = GLOBAL_iFusionMarketing Or iKey = 190 Or iKey = 95 Or iKey = Keys.Oemplus Or iKey = Keys.OemMinus Or iKey = Keys.Oemcomma Or iKey = Keys.Oemtilde Or iKey = Keys.OemPipe Or iKey = Keys.OemQuotes Or iKey = Keys.OemQuestion Or iKey = Keys.Multiply Or iKey = Keys.Add Or iKey = Keys.Subtract Or iKey = Keys.Divide Or iKey = Keys.OemOpenBrackets Or iKey = Keys.OemCloseBrackets Or iKey = Keys.OemSemicolon Then 'RestaurantMod-V14.0 'Changed Value
+                    If iKey >= Keys.A And iKey <= Keys.Z Or (iKey >= Keys.D0 And iKey <= Keys.D9) Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Decimal Or iKey = Keys.Space Or iKey = Keys.OemPeriod Or iKey = 95 Or iKey = Keys.Oemplus Or iKey = Keys.OemMinus Or iKey = Keys.Oemcomma Or iKey = Keys.Oemtilde Or iKey = Keys.OemPipe Or iKey = Keys.OemQuotes Or iKey = Keys.OemQuestion Or iKey = Keys.Multiply Or iKey = Keys.Add Or iKey = Keys.Subtract Or iKey = Keys.Divide Or iKey = Keys.OemOpenBrackets Or iKey = Keys.OemCloseBrackets Or iKey = Keys.OemSemicolon Then 'RestaurantMod-V14.0 'Changed Value
                         'ok, key is allowed
                         Return False
                     Else
@@ -1392,7 +1392,7 @@ Public Module mdlStandard
                     Return True
                 Else
                     'see if key is numeric
-                    If (((iKey >= Keys.D0 And iKey <= Keys.D9) Or iKey = Keys.Decimal Or iKey = 46 Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back Or iKey = 190)) Then
+                    If (((iKey >= Keys.D0 And iKey <= Keys.D9) Or iKey = Keys.Decimal Or iKey = 46 Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back Or iKey = Keys.OemPeriod)) Then
                         'key is numeric, but we know at this point it's also ONE decimal
                         Return False
                     Else
@@ -1409,7 +1409,7 @@ Public Module mdlStandard
                     Return True
                 Else
                     'see if key is numeric
-                    If (((iKey >= Keys.D0 And iKey <= Keys.D9) Or iKey = Keys.Decimal Or iKey = 46 Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back Or iKey = 190)) Then
+                    If (((iKey >= Keys.D0 And iKey <= Keys.D9) Or iKey = Keys.Decimal Or iKey = 46 Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back Or iKey = Keys.OemPeriod)) Then
                         'key is numeric, but we know at this point it's also ONE decimal
                         Return False
                     Else
@@ -1425,11 +1425,11 @@ Public Module mdlStandard
                 If CheckingForDecimal(strString, iKey, 3) Then
                     Return True
                 Else
-                    If (iKey = Keys.Decimal Or iKey = 190) And (InStr(strString, ".") > 0) Then
+                    If (iKey = Keys.Decimal Or iKey = Keys.OemPeriod) And (InStr(strString, ".") > 0) Then
                         Return True
                     Else
                         'see if key is numeric
-                        If (((iKey >= Keys.D0 And iKey <= Keys.D9) Or iKey = Keys.Decimal Or iKey = 46 Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back Or iKey = 190)) Then
+                        If (((iKey >= Keys.D0 And iKey <= Keys.D9) Or iKey = Keys.Decimal Or iKey = 46 Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back Or iKey = Keys.OemPeriod)) Then
                             'key is numeric, but we know at this point it's also ONE decimal
                             Return False
                         Else
@@ -1455,7 +1455,7 @@ Public Module mdlStandard
                 'key must be either number or date 'slash' character
 
                 'see if key is numeric
-                If ((iKey >= Keys.D0 And iKey <= Keys.D9) Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back) Or iKey = Keys.OemMinus Or iKey = 47 Or iKey = Keys.Decimal Or iKey = 46 Or iKey = 190 Or iKey = Keys.Subtract Or iKey = Keys.Divide Or iKey = Keys.OemQuestion Or iKey = Keys.OemMinus Then 'RestaurantMod-V14.0 'Changed Value
+                If ((iKey >= Keys.D0 And iKey <= Keys.D9) Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9) Or iKey = Keys.Back) Or iKey = Keys.OemMinus Or iKey = 47 Or iKey = Keys.Decimal Or iKey = 46 Or iKey = Keys.OemPeriod Or iKey = Keys.Subtract Or iKey = Keys.Divide Or iKey = Keys.OemQuestion Or iKey = Keys.OemMinus Then 'RestaurantMod-V14.0 'Changed Value
                     'ok, key is allowed
                     Return False
                 Else
@@ -1473,11 +1473,11 @@ Public Module mdlStandard
 
         iStartingPosition = InStr(strString, ".")
 
-        If (iKey = Keys.Decimal Or iKey = 190) And (iStartingPosition > 0) Then
+        If (iKey = Keys.Decimal Or iKey = Keys.OemPeriod) And (iStartingPosition > 0) Then
             Return True
         Else
             If (iStartingPosition > 0) AndAlso ((iKey >= Keys.D0 And iKey <= Keys.D9) Or (iKey >= Keys.NumPad0 And iKey <= Keys.NumPad9)) Then 'EForm Modification
-                If Len(strString.Substring(iStartingPosition, SetFormatOfControlExtracted(strString, iStartingPosition))) = iDigitAfterDecimal Then
+                If Len(strString.Substring(iStartingPosition, LengthAfterPosition(strString, iStartingPosition))) = iDigitAfterDecimal Then
                     'if the control is already 
                     Return True
                 End If
@@ -1656,8 +1656,7 @@ lblerror:
 
     Public Function ExtractTable(ByVal Dataset As DataSet) As DataTable
 
-        Dim MydataTable = Dataset.Tables(0)
-        Return MydataTable
+        Return Dataset.Tables(0)
     End Function
 
     Public Function FormatIndian(ByVal Amount As Double, ByVal iNoOfDigitAfterDecimal As Integer) As String
@@ -1667,7 +1666,7 @@ lblerror:
         Dim j As Long = 0
         Dim strAfterDecimal As String = ""
         Dim strNumber As String = ""
-        Dim lngIndArr() As String
+        Dim strIndArr() As String
 
         If iNoOfDigitAfterDecimal > 0 Then
             strAfterDecimal = "." & Replace(Space(iNoOfDigitAfterDecimal), " ", "0")
@@ -1685,21 +1684,21 @@ lblerror:
         End If
 
         i = (Len(strNumber) - 2) \ 2
-        ReDim lngIndArr(i)
-        lngIndArr(i) = Mid(strNumber, (Len(strNumber) - 2))
+        ReDim strIndArr(i)
+        strIndArr(i) = Mid(strNumber, (Len(strNumber) - 2))
         j = (Len(strNumber) - 4)
 
         Do While j > 0
             i = i - 1
-            lngIndArr(i) = Mid(strNumber, j, 2)
+            strIndArr(i) = Mid(strNumber, j, 2)
             j = j - 2
         Loop
         If j = 0 Then
-            lngIndArr(0) = strNumber.Substring(0, 1)
+            strIndArr(0) = strNumber.Substring(0, 1)
         End If
 
-        FormatIndian = Join(lngIndArr, ",") & strAfterDecimal
-        lngIndArr = Nothing
+        FormatIndian = Join(strIndArr, ",") & strAfterDecimal
+        strIndArr = Nothing
 
     End Function
 
@@ -2704,7 +2703,7 @@ err__rgb2Hex:
 
             For iRow = 0 To rstemp.Tables(i).Rows.Count - 1
                 For iCol = 0 To rstemp.Tables(i).Columns.Count - 1
-                    If Array.BinarySearch(arrIsComputed, CType(rstemp.Tables(i).Columns(iCol).Caption.ToString(), String)) > 0 Then
+                    If Array.BinarySearch(arrIsComputed, rstemp.Tables(i).Columns(iCol).Caption) > 0 Then
 
                         'DO NOTHING
                     Else
