@@ -122,7 +122,7 @@ Public Class DataService
         Return ms.ToArray()
     End Function
 
-    Public Function InsertUpdateDelete(ByRef xElement As XElement, ByRef output1 As Object, ByRef Message As Object, ByVal UserID As Integer, ByVal a As Integer, ByVal b As Boolean, ByVal c As Integer, ByVal d As Integer, ByVal e As Integer, ByVal f As Integer, ByVal g As Boolean, ByVal h As GlobalHashTableMLExportImportDataType, ByVal i As Integer, ByVal j As Integer, ByVal k As Integer, ByVal l As Integer, ByVal m As String, ByVal n As Boolean, ByVal o As Boolean, ByVal p As Boolean, ByVal q As Integer, ByVal r As Integer, ByVal IncomingVersion As String, ByVal IncomingHash As String, ByVal s As Boolean, ByVal t As Boolean, ByVal u As Boolean, ByVal CompressData As Byte(), ByVal bCompress As Boolean, ByVal v As Integer, ByVal w As String) As Boolean Implements IService1.InsertUpdateDelete
+    Public Function InsertUpdateDelete(ByRef xElement As XElement, ByRef output1 As Object, ByRef Message As Object, ByVal UserID As Integer, ByVal _ApplicayionType As Integer, ByVal _AllowEntryInDemo As Boolean, ByVal _Userrights_Add As Integer, ByVal _Userrights_Modify As Integer, ByVal _Userrights_Delete As Integer, ByVal _DigitAfterDecimalRateAndAmount As Integer, ByVal bExportData As Boolean, ByVal iMLDataType As GlobalHashTableMLExportImportDataType, ByVal iCreateLocationID As Integer, ByVal iModifyLocationID As Integer, ByVal iForOrToLocationID As Integer, ByVal iFromLocationID As Integer, ByVal strReturnKey As String, ByVal bFromOutside As Boolean, ByVal bSecurutyCheck As Boolean, ByVal bValidateXML As Boolean, ByVal iTimeOut As Integer, ByVal iCheckNoOfTime As Integer, ByVal IncomingVersion As String, ByVal IncomingHash As String, ByVal RemoteInsert As Boolean, ByVal CheckForDuplication As Boolean, ByVal bSeedData As Boolean, ByVal CompressData As Byte(), ByVal bCompress As Boolean, ByVal iPriority As Integer, ByVal strConnectionString As String) As Boolean Implements IService1.InsertUpdateDelete
         Message = Refuse(IncomingVersion, IncomingHash)
         If Message = "" Then Message = Apply(If(bCompress, Unzip(CompressData), xElement))
         output1 = 0
@@ -130,7 +130,7 @@ Public Class DataService
         Return Message = ""
     End Function
 
-    Public Function SendDataToRootLocation(ByRef CompressData As Byte(), ByRef xElement As XElement, ByRef Message As Object, ByVal a As Integer, ByVal iFromLocationID As Integer, ByVal iForLocationID As Integer, ByVal iOutBoxID As Double, ByVal iUserID As Integer, ByVal IncomingHash As String, ByVal IncomingVersion As String, ByVal iPriority As Integer) As Boolean Implements IService1.SendDataToRootLocation
+    Public Function SendDataToRootLocation(ByRef CompressData As Byte(), ByRef xElement As XElement, ByRef Message As Object, ByVal _DigitAfterDecimalRateAndAmount As Integer, ByVal iFromLocationID As Integer, ByVal iForLocationID As Integer, ByVal iOutBoxID As Double, ByVal iUserID As Integer, ByVal IncomingHash As String, ByVal IncomingVersion As String, ByVal iPriority As Integer) As Boolean Implements IService1.SendDataToRootLocation
         Message = Refuse(IncomingVersion, IncomingHash)
         If Message = "" Then Message = Apply(If(xElement, Unzip(CompressData)))
         CompressData = Nothing
@@ -170,47 +170,47 @@ Public Class DataService
     End Sub
 
 #Region "Not called by BraviRia"
-    Public Function ValidateLogin(ByVal a As String, ByVal b As String, ByVal c As Object) As XElement Implements IService1.ValidateLogin
+    Public Function ValidateLogin(ByVal UserName As String, ByVal Password As String, ByVal Message As Object) As XElement Implements IService1.ValidateLogin
         Throw New NotSupportedException()
     End Function
 
-    Public Function InsertUpdateDeleteForJScript(ByRef a As String, ByRef b As Object, ByRef c As Object, ByVal d As Integer, ByVal e As Integer, ByVal f As Boolean, ByVal g As Integer, ByVal h As Integer, ByVal i As Integer, ByVal j As Integer, ByVal k As Boolean, ByVal l As GlobalHashTableMLExportImportDataType, ByVal m As Integer, ByVal n As Integer, ByVal o As Integer, ByVal p As Integer, ByVal q As String, ByVal r As Boolean, ByVal s As Boolean, ByVal t As Boolean, ByVal u As Integer, ByVal v As Integer, ByVal w As String, ByVal x As String, ByVal y As Boolean, ByVal z As Boolean, ByVal aa As String, ByVal ab As Integer) As Boolean Implements IService1.InsertUpdateDeleteForJScript
+    Public Function InsertUpdateDeleteForJScript(ByRef sXElement As String, ByRef output1 As Object, ByRef Message As Object, ByVal UserID As Integer, ByVal _ApplicayionType As Integer, ByVal _AllowEntryInDemo As Boolean, ByVal _Userrights_Add As Integer, ByVal _Userrights_Modify As Integer, ByVal _Userrights_Delete As Integer, ByVal _DigitAfterDecimalRateAndAmount As Integer, ByVal bExportData As Boolean, ByVal iMLDataType As GlobalHashTableMLExportImportDataType, ByVal iCreateLocationID As Integer, ByVal iModifyLocationID As Integer, ByVal iForOrToLocationID As Integer, ByVal iFromLocationID As Integer, ByVal strReturnKey As String, ByVal bFromOutside As Boolean, ByVal bSecurutyCheck As Boolean, ByVal bValidateXML As Boolean, ByVal iTimeOut As Integer, ByVal iCheckNoOfTime As Integer, ByVal IncomingVersion As String, ByVal IncomingHash As String, ByVal RemoteInsert As Boolean, ByVal CheckForDuplication As Boolean, ByVal HashString As String, ByVal iPriority As Integer) As Boolean Implements IService1.InsertUpdateDeleteForJScript
         Throw New NotSupportedException()
     End Function
 
-    Public Function GetJsonDataForJScript(ByRef a As String, ByVal b As String) As String Implements IService1.GetJsonDataForJScript
+    Public Function GetJsonDataForJScript(ByRef listDataTypes As String, ByVal queryString As String) As String Implements IService1.GetJsonDataForJScript
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteMobiData(ByRef a As String, ByVal b As String, ByVal c As String, ByVal d As String, ByVal e As String, ByVal f As Boolean) As String() Implements IService1.ExecuteMobiData
+    Public Function ExecuteMobiData(ByRef message As String, ByVal dllName As String, ByVal className As String, ByVal methodName As String, ByVal parameterList As String, ByVal xmlAvailable As Boolean) As String() Implements IService1.ExecuteMobiData
         Throw New NotSupportedException()
     End Function
 
-    Public Function PrintKOT(ByRef a As Object, ByVal b As String, ByVal c As String, ByVal d As Double, ByVal e As String, ByVal f As Integer, ByVal g As Integer, ByVal h As Integer, ByVal i As Integer, ByVal j As String, ByVal k As String) As Boolean Implements IService1.PrintKOT
+    Public Function PrintKOT(ByRef Message As Object, ByVal voucherOptionData As String, ByVal posPrintOptionData As String, ByVal serialNumber As Double, ByVal StationName As String, ByVal CreateLocation As Integer, ByVal ModifyLocation As Integer, ByVal ForLocation As Integer, ByVal MLDefaultLocation As Integer, ByVal DateDisplayFormat As String, ByVal TimeDisplayFormat As String) As Boolean Implements IService1.PrintKOT
         Throw New NotSupportedException()
     End Function
 
-    Public Function PrintBill(ByRef a As Object, ByVal b As Double, ByVal c As String, ByVal d As String, ByVal e As String, ByVal f As Integer, ByVal g As Integer, ByVal h As Integer, ByVal i As Integer, ByVal j As String, ByVal k As String, ByVal l As Integer) As Boolean Implements IService1.PrintBill
+    Public Function PrintBill(ByRef Message As Object, ByVal serialNumber As Double, ByVal StationName As String, ByVal POSPrintOption As String, ByVal VoucherOption As String, ByVal CreateLocation As Integer, ByVal ModifyLocation As Integer, ByVal ForLocation As Integer, ByVal CurrentLocation As Integer, ByVal MainDateDisplayFormat As String, ByVal MainTimeDisplayFormat As String, ByVal MLDefaultLocation As Integer) As Boolean Implements IService1.PrintBill
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteDataset_SP(ByRef a As Object, ByVal b As String, ByVal c As SqlParameter(), ByVal d As Integer) As DataSet Implements IService1.ExecuteDataset_SP
+    Public Function ExecuteDataset_SP(ByRef Message As Object, ByVal spName As String, ByVal sqlParams As SqlParameter(), ByVal iTimeOut As Integer) As DataSet Implements IService1.ExecuteDataset_SP
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteDataset_Query(ByRef a As Object, ByVal b As String, ByVal c As Boolean, ByVal d As SqlParameter(), ByVal e As Integer) As Byte() Implements IService1.ExecuteDataset_Query
+    Public Function ExecuteDataset_Query(ByRef Message As Object, ByVal sCommandText As String, ByVal IsStoredProc As Boolean, ByVal sqlParams As SqlParameter(), ByVal iTimeOut As Integer) As Byte() Implements IService1.ExecuteDataset_Query
         Throw New NotSupportedException()
     End Function
 
-    Public Sub AddXmlForQuery(ByRef a As XElement, ByVal b As String) Implements IService1.AddXmlForQuery
+    Public Sub AddXmlForQuery(ByRef xElement As XElement, ByVal sQuery As String) Implements IService1.AddXmlForQuery
         Throw New NotSupportedException()
     End Sub
 
-    Public Function SaveDataToInbox(ByRef a As String, ByRef b As Object, ByVal c As Double, ByVal d As Integer, ByVal e As Integer) As Boolean Implements IService1.SaveDataToInbox
+    Public Function SaveDataToInbox(ByRef strData As String, ByRef Message As Object, ByVal dblOutboxID As Double, ByVal iCurrentLocationID As Integer, ByVal iFromLocationID As Integer) As Boolean Implements IService1.SaveDataToInbox
         Throw New NotSupportedException()
     End Function
 
-    Public Sub GetServerAndDB(ByRef a As String, ByRef b As String) Implements IService1.GetServerAndDB
+    Public Sub GetServerAndDB(ByRef ServerName As String, ByRef DBName As String) Implements IService1.GetServerAndDB
         Throw New NotSupportedException()
     End Sub
 
@@ -218,31 +218,31 @@ Public Class DataService
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteReader(ByRef a As Object, ByVal b As String, ByVal c As Integer) As Object Implements IService1.ExecuteReader
+    Public Function ExecuteReader(ByRef Message As Object, ByVal sCommandText As String, ByVal iTimeOut As Integer) As Object Implements IService1.ExecuteReader
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteReader_SP(ByRef a As Object, ByVal b As String, ByVal c As SqlParameter(), ByVal d As Integer) As Object Implements IService1.ExecuteReader_SP
+    Public Function ExecuteReader_SP(ByRef Message As Object, ByVal spName As String, ByVal sqlParams As SqlParameter(), ByVal iTimeOut As Integer) As Object Implements IService1.ExecuteReader_SP
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteReader_Query(ByRef a As Object, ByVal b As Boolean, ByVal c As String, ByVal d As SqlParameter(), ByVal e As Integer) As Object Implements IService1.ExecuteReader_Query
+    Public Function ExecuteReader_Query(ByRef Message As Object, ByVal IsStoredProc As Boolean, ByVal sCommandText As String, ByVal sqlParams As SqlParameter(), ByVal iTimeOut As Integer) As Object Implements IService1.ExecuteReader_Query
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteNonQuery(ByRef a As Object, ByVal b As String, ByVal c As Integer, ByVal d As Byte(), ByVal e As Boolean) As Integer Implements IService1.ExecuteNonQuery
+    Public Function ExecuteNonQuery(ByRef Message As Object, ByVal sCommandText As String, ByVal iTimeOut As Integer, ByVal CompressData As Byte(), ByVal bCompress As Boolean) As Integer Implements IService1.ExecuteNonQuery
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteNonQuery_SP(ByRef a As Object, ByVal b As String, ByVal c As SqlParameter(), ByVal d As Integer, ByVal e As Boolean) As Integer Implements IService1.ExecuteNonQuery_SP
+    Public Function ExecuteNonQuery_SP(ByRef Message As Object, ByVal spName As String, ByVal sqlParams As SqlParameter(), ByVal iTimeOut As Integer, ByVal blnShowDeadlock As Boolean) As Integer Implements IService1.ExecuteNonQuery_SP
         Throw New NotSupportedException()
     End Function
 
-    Public Function ExecuteNonQuery_Query(ByRef a As Object, ByVal b As Boolean, ByVal c As String, ByVal d As Integer) As Integer Implements IService1.ExecuteNonQuery_Query
+    Public Function ExecuteNonQuery_Query(ByRef Message As Object, ByVal IsStoredProc As Boolean, ByVal sCommandText As String, ByVal iTimeOut As Integer) As Integer Implements IService1.ExecuteNonQuery_Query
         Throw New NotSupportedException()
     End Function
 
-    Public Function GetXMLData(ByRef a As String(), ByVal b As String, ByVal c As Object, ByVal d As String, ByVal e As String) As XElement Implements IService1.GetXMLData
+    Public Function GetXMLData(ByRef listFields As String(), ByVal queryString As String, ByVal Message As Object, ByVal XMLRoot As String, ByVal XMLFirstElement As String) As XElement Implements IService1.GetXMLData
         Throw New NotSupportedException()
     End Function
 #End Region
