@@ -3,7 +3,7 @@ Imports System.Net
 Imports BraviRia
 
 ''' <summary>
-''' Jobs 4, 5 and 11: sending and receiving by IP through the data service stand-ins, the helper
+''' Sending and receiving by IP through the data service stand-ins, the helper
 ''' programs of the link without IP, and the branches these rest on.
 ''' </summary>
 Public Class DataServiceTests
@@ -78,7 +78,7 @@ Public Class DataServiceTests
         End Sub
     End Class
 
-    ''' <summary>Job 4, with a wrong user 1 password at the branch and head office named by the RemoteService setting.</summary>
+    ''' <summary>Sending by IP, with a wrong user 1 password at the branch and head office named by the RemoteService setting.</summary>
     <Fact>
     Public Sub SendByIPAppliesTheOutboxAtHeadOffice()
         Using pair As New Pair()
@@ -91,7 +91,7 @@ Public Class DataServiceTests
         End Using
     End Sub
 
-    ''' <summary>Job 5: only the rows for this location come, and each is gone at head office once applied.</summary>
+    ''' <summary>Receiving by IP: only the rows for this location come, and each is gone at head office once applied.</summary>
     <Fact>
     Public Sub ReceiveByIPAppliesHeadOfficeRowsForTheBranch()
         Using pair As New Pair()
@@ -104,7 +104,7 @@ Public Class DataServiceTests
         End Using
     End Sub
 
-    ''' <summary>Job 11: at location 1 with the link without IP, the relay and the API program start.</summary>
+    ''' <summary>At location 1 with the link without IP, the relay and the API program start.</summary>
     <Fact>
     Public Sub LinkWithoutIPStartsTheRelayAndTheApi()
         Using site As New Site("relay")

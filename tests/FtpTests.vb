@@ -42,7 +42,7 @@ Public Class FtpServer
     End Sub
 End Class
 
-''' <summary>Jobs 8 and 9: sending and receiving by FTP.</summary>
+''' <summary>Sending and receiving by FTP.</summary>
 Public Class FtpTests
     Implements IClassFixture(Of FtpServer)
 

@@ -94,7 +94,7 @@ Public Class MailServers
     End Sub
 End Class
 
-''' <summary>Jobs 6 and 7: sending and receiving the outbox rows by e-mail.</summary>
+''' <summary>Sending and receiving the outbox rows by e-mail.</summary>
 Public Class MailTests
     Implements IClassFixture(Of MailServers)
 

@@ -1,6 +1,6 @@
 Imports BraviRia
 
-''' <summary>Rules of the shared module and the XML validator that no job reaches yet.</summary>
+''' <summary>Rules of the shared module and the XML validator that the send and receive paths do not reach yet.</summary>
 Public Class StandardTests
     Private Shared Function Table(ByVal name As String, ByVal ParamArray fields As String()) As XElement
         Return New XElement("Insert", New XAttribute("Table", name), fields.Select(Function(f) New XElement(f.Split("="c)(0), f.Split("="c)(1))))

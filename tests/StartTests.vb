@@ -1,7 +1,7 @@
 Imports System.Diagnostics
 Imports BraviRia
 
-''' <summary>Jobs 1, 2, 3 and 12: starting and closing BraviRia, and the rules the start rests on.</summary>
+''' <summary>Starting and closing BraviRia, and the rules the start rests on.</summary>
 Public Class StartTests
     Private Shared Function Run(ByVal command As String, ByVal args As String) As String
         Dim p = Process.Start(New ProcessStartInfo(command, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
